@@ -48,6 +48,7 @@ Public Class CCapture
     '-enumeration----------------------------------------------------------------
 
     Enum Stream_Status
+        UNDEF = -1
         STOPPED
         CAPTURING
         STALLED

@@ -20,6 +20,7 @@ Public Class CPlayback
     End Structure
 
     Public Enum Stream_Status
+        UNDEF = -1
         STOPPED
         PLAYING
         STALLED

@@ -1,0 +1,12 @@
+#!/usr/bin/env bash
+# Builds every part, stubs/ included, and runs all the tests: bash build.sh
+set -uo pipefail
+cd "$(dirname "$0")"
+dotnet build all.slnx -nologo -v q || exit 1
+runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
+export MONO_IOMAP=all HOME="$(mktemp -d)"    # tests keep their registry values apart
+cd tests/bin/Debug/net48
+xvfb-run -a mono "$runner" Tests.dll -noshadow | tee /tmp/xunit.log
+rc=${PIPESTATUS[0]}
+awk '/Tests  Total:/{gsub(",","");t=$3;e=$5;f=$7;s=$9; printf "%d passed, %d failed, %d skipped\n", t-e-f-s, e+f, s}' /tmp/xunit.log
+exit $rc

@@ -1,0 +1,43 @@
+Imports System.IO
+
+''' <summary>Input files made by the tests: PCM WAV files of a sine tone, and their bytes.</summary>
+Public Module TestFiles
+
+    Public Function NewFolder() As String
+        Dim path_str As String = Path.Combine(Path.GetTempPath(), "bs_tests_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(path_str)
+        Return path_str
+    End Function
+
+    ''' <summary>16-bit PCM samples of a sine tone, interleaved over the channels.</summary>
+    Public Function Tone(ByVal rate_int As Integer, ByVal channels_int As Integer, ByVal seconds_dbl As Double, Optional ByVal hz_dbl As Double = 440) As Byte()
+        Dim frames_int As Integer = CInt(rate_int * seconds_dbl)
+        Dim data_byt(frames_int * channels_int * 2 - 1) As Byte
+        For i As Integer = 0 To frames_int - 1
+            Dim sample_byt() As Byte = BitConverter.GetBytes(CShort(Math.Round(10000 * Math.Sin(2 * Math.PI * hz_dbl * i / rate_int))))
+            For c As Integer = 0 To channels_int - 1
+                Array.Copy(sample_byt, 0, data_byt, (i * channels_int + c) * 2, 2)
+            Next
+        Next
+        Return data_byt
+    End Function
+
+    Public Sub WriteWave(ByVal path_str As String, ByVal rate_int As Integer, ByVal channels_int As Integer, ByVal data_byt() As Byte)
+        Using w As New BinaryWriter(File.Create(path_str))
+            w.Write("RIFF".ToCharArray) : w.Write(36 + data_byt.Length) : w.Write("WAVEfmt ".ToCharArray)
+            w.Write(16) : w.Write(CShort(1)) : w.Write(CShort(channels_int)) : w.Write(rate_int)
+            w.Write(rate_int * channels_int * 2) : w.Write(CShort(channels_int * 2)) : w.Write(CShort(16))
+            w.Write("data".ToCharArray) : w.Write(data_byt.Length) : w.Write(data_byt)
+        End Using
+    End Sub
+
+    Public Function WaitFor(ByVal condition As Func(Of Boolean), ByVal timeout_ms As Integer) As Boolean
+        Dim clock As Stopwatch = Stopwatch.StartNew()
+        Do Until condition()
+            If clock.ElapsedMilliseconds > timeout_ms Then Return False
+            Threading.Thread.Sleep(20)
+        Loop
+        Return True
+    End Function
+
+End Module
