@@ -6,7 +6,7 @@ dotnet build all.slnx -nologo -v q || exit 1
 runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
 export MONO_IOMAP=all HOME="$(mktemp -d)"    # tests keep their registry values apart
 cd tests/bin/Debug/net48
-xvfb-run -a mono "$runner" Tests.dll -noshadow | tee /tmp/xunit.log
+xvfb-run -a mono "$runner" Tests.exe -noshadow | tee /tmp/xunit.log
 rc=${PIPESTATUS[0]}
 awk '/Tests  Total:/{gsub(",","");t=$3;e=$5;f=$7;s=$9; printf "%d passed, %d failed, %d skipped\n", t-e-f-s, e+f, s}' /tmp/xunit.log
 exit $rc

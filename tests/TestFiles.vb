@@ -1,7 +1,22 @@
 Imports System.IO
 
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>Input files made by the tests: PCM WAV files of a sine tone, and their bytes.</summary>
 Public Module TestFiles
+
+    Public Sub Main()
+    End Sub
+
+    ''' <summary>
+    ''' The runner's test domain has no entry assembly, which the programs name their settings
+    ''' file after; running this assembly's empty Main makes it the entry assembly.
+    ''' </summary>
+    Public Sub UseAsEntryAssembly()
+        If Reflection.Assembly.GetEntryAssembly() Is Nothing Then
+            AppDomain.CurrentDomain.ExecuteAssembly(GetType(TestFiles).Assembly.Location)
+        End If
+    End Sub
 
     Public Function NewFolder() As String
         Dim path_str As String = Path.Combine(Path.GetTempPath(), "bs_tests_" & Guid.NewGuid().ToString("N"))
@@ -38,6 +53,20 @@ Public Module TestFiles
             Threading.Thread.Sleep(20)
         Loop
         Return True
+    End Function
+
+End Module
+
+''' <summary>Calls the private members of a form, as its own event handlers do.</summary>
+Public Module Privates
+
+    Public Function CallPrivate(ByVal target As Object, ByVal name_str As String, ByVal ParamArray args() As Object) As Object
+        Dim method As Reflection.MethodInfo = target.GetType().GetMethod(name_str, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Return method.Invoke(target, args)
+    End Function
+
+    Public Function GetPrivate(ByVal target As Object, ByVal name_str As String) As Object
+        Return target.GetType().GetField(name_str, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(target)
     End Function
 
 End Module

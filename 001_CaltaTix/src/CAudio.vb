@@ -31,6 +31,10 @@ Public Class CAudio
     Public Delegate Function ReadMore(ByVal count_int As Integer, ByRef data_byt As Byte()) As Integer
     Public Delegate Function WriteMore(ByVal count_int As Integer, ByRef data_byt As Byte()) As Boolean
 
+    Public Enum ErrorCodes As Integer
+        NO_ERROR = 0
+    End Enum
+
     Public Structure Channel_Info
         Dim channels_int As Integer
         Dim sampling_rate_int As Integer

@@ -25,7 +25,7 @@ Class CInputLive
 
     Public Overrides ReadOnly Property ChannelInfo() As CAudio.Channel_Info
         Get
-            ChannelInfo = CommonServer.Audio_obj.Stream(mSrcStream_int)
+            ChannelInfo = CommonServer.Audio_obj.ChannelInfo(mSrcStream_int)
         End Get
     End Property
 

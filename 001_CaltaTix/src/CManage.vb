@@ -29,6 +29,7 @@ Public Class CManage
         SCRIPT_SET
         SCRIPT_TEST
         SCRIPT_LIST
+        SCRIPT_DATA
     End Enum
 
     Private mServerManagementFeaturesEnabled_bool As Boolean
@@ -144,7 +145,7 @@ Public Class CManage
         Dim ScriptFile_str As String
 
         Select Case script_int
-            Case CManage.MANAGER_SCRIPTS.SCRIPT_LIST
+            Case CManage.MANAGER_SCRIPTS.SCRIPT_LIST, CManage.MANAGER_SCRIPTS.SCRIPT_DATA
                 ScriptFile_str = CManage.MANAGER_LIST
             Case CManage.MANAGER_SCRIPTS.SCRIPT_PING
                 ScriptFile_str = MANAGER_PING

@@ -14,6 +14,11 @@ Friend Class CPreset
 
 #Region " Public constants "
 	Public Const DEFAULT_PRESET As Integer = 7
+
+	Public Enum PresetLabelsEnum As Integer
+		CUSTOM = 0
+		NETWORK_CABLE = DEFAULT_PRESET
+	End Enum
 #End Region
 
 #Region " Public shared variables "

@@ -5,6 +5,10 @@ Friend Class CQcode
   
   ' Code configuration
 
+  Public Enum CipherCodes As Integer
+    NETWORK_2_WAY = 1
+  End Enum
+
   Private Const QUICK_CYPHER_CHARSET As String = "9n8Jb7v6c5x4w3Vm2WlK1k0+CNjBhAgZfEdRsTqYpUoGiFuDyStQHrPeOzIa/XML"
   Private Const QUICK_ALTERNATE_CHARSET As String = "GiFuXWDyStQk0+CN8Jb7v6jBhAgZfL9nHrc5x4EK1dMw3Vm2RsTqYpPeOzIa/lUo"
 

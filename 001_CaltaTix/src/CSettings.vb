@@ -81,6 +81,16 @@ Class CSettings
 
 
 
+    Public Property Key(ByVal key_str As String) As String
+        Get
+            Return Item(key_str)
+        End Get
+        Set(ByVal Value As String)
+            Item(key_str) = Value
+        End Set
+    End Property
+
+
     ' ---------------------------------------
     '   public methods
     ' ---------------------------------------

@@ -128,7 +128,7 @@ Friend Class NumericTextBox : Inherits TextBox
 #Region " Private Methods "
 
     Private Function is_valid_char(ByVal char_str As String) As Boolean
-        Dim valid_chars_str As String = ""
+        Dim valid_chars_str As String = "0123456789" & ControlChars.Back
 
         If mHexadecimal_bool Then
             valid_chars_str += "ABCDEFabcdef"

@@ -50,7 +50,7 @@ Public Class frmAbout
         End If
     End Sub
 
-    Private Sub cmdAboutCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdAboutCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAboutCopy.Click
         Clipboard.SetDataObject(txtAboutInstallationCode.Text)
     End Sub
 

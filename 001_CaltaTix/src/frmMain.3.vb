@@ -634,7 +634,7 @@ Partial Public Class frmMain
 
         If Len(path_str) > 0 Then
             'if no relative folder then use system default folder
-            If InStr(path_str, "\") = 0 Then
+            If InStr(path_str, "\") = 0 And InStr(path_str, Path.DirectorySeparatorChar) = 0 Then
                 ' e.g. "show.bss" becomes the folder path followed by "show.bss".
                 path_str = mCustomSettingsFolder_str + path_str
             End If
