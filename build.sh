@@ -2,6 +2,9 @@
 # Builds every part, stubs/ included, and runs all the tests: bash build.sh
 set -uo pipefail
 cd "$(dirname "$0")"
+for lib in vorbenc vorbdec; do    # the native Vorbis stand-ins, copied next to each exe by the build
+    gcc -shared -fPIC -O2 -o stubs/vorbis/lib$lib.so stubs/vorbis/$lib.c -lvorbisenc -lvorbis -logg -lm || exit 1
+done
 dotnet build all.slnx -nologo -v q || exit 1
 runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
 export MONO_IOMAP=all HOME="$(mktemp -d)"    # tests keep their registry values apart

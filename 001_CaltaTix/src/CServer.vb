@@ -412,7 +412,7 @@ Public Class CServer
             Case CUpload.UploadEvents.READY
                 ' LIVE audio starts out as SYNTH, and the real input is switched in only once the
                 ' upload reports READY.
-                If mAudioSource_int = AudioSources.LIVE And Me.mCodecVorbis_obj.AudioSource = CodecVorbis.AudioSources.SYNTH Then
+                If mAudioSource_int = AudioSources.LIVE AndAlso Me.mCodecVorbis_obj.AudioSource = CodecVorbis.AudioSources.SYNTH Then
                     mCodecVorbis_obj.AudioSource = CodecVorbis.AudioSources.LIVE
                 End If
                 mReceivedReadySignal_bool = True

@@ -1,5 +1,5 @@
 ' Stand-in for the KA.Audio.VuMeter control, which cannot be had here. It draws Level against
-' LevelMax as a bar of LEDs in the three LED colours; the analog dial is not drawn.
+' LevelMax as a needle on a plain dial (AnalogMeter) or as a bar of LEDs in the three LED colours.
 Imports System.Drawing
 Imports System.Windows.Forms
 
@@ -69,6 +69,17 @@ Public Class VuMeter
 
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
         MyBase.OnPaint(e)
+        If AnalogMeter Then
+            ' the needle sweeps from 135 to 45 degrees, pivoting below the middle of the bottom edge
+            Dim angle_dbl As Double = Math.PI * (0.75 - 0.5 * mLevel_int / mLevelMax_int)
+            Dim pivot As New PointF(Width / 2.0F, Height * 1.1F)
+            Dim length_sng As Single = Height * 0.95F
+            e.Graphics.Clear(DialBackground)
+            Using pen As New Pen(NeedleColor, 2)
+                e.Graphics.DrawLine(pen, pivot, New PointF(pivot.X + length_sng * CSng(Math.Cos(angle_dbl)), pivot.Y - length_sng * CSng(Math.Sin(angle_dbl))))
+            End Using
+            Return
+        End If
         Dim count_int As Integer = Led1Count + Led2Count + Led3Count
         If count_int <= 0 Then Return
         ' LEDs lit: the share of Level in LevelMax, rounded up so that any level lights one
