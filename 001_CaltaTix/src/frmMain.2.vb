@@ -135,10 +135,11 @@ Partial Public Class frmMain
             mServer_obj.ExitRequest = True
             mServer_obj.StopServer()
             ' While a transfer runs the close is cancelled, with ExitRequest set before
-            ' StopServer. Audio_obj is still released below either way.
+            ' StopServer; Audio_obj stays for the codecs that are still stopping.
             e.Cancel = True
+        Else
+            Audio_obj = Nothing
         End If
-        Audio_obj = Nothing
     End Sub
 
     Private Sub chkOptFtpRetryEnabled_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkOptFtpRetryEnabled.CheckedChanged
