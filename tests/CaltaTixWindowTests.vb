@@ -6,20 +6,12 @@ Imports Xunit
 <Collection("CaltaTix")>
 Public Class CaltaTixWindowTests
 
-    Private Shared Function OpenWindow() As frmMain
-        UseAsEntryAssembly()
-        Dim form As New frmMain
-        form.Show()
-        Application.DoEvents()
-        Return form
-    End Function
-
     <Fact>
     Public Sub Start_lists_mixer_lines_and_writes_defaults_and_install_code()
         UseAsEntryAssembly()
         Dim settings_path_str As String = New CSettings(True).Path
         File.Delete(settings_path_str)
-        Dim form As frmMain = OpenWindow()
+        Dim form As frmMain = OpenCaltaTix()
         Try
             Assert.Equal(3, form.cboLiveAudio.Items.Count)
             Assert.True(File.Exists(settings_path_str))
@@ -46,7 +38,7 @@ Public Class CaltaTixWindowTests
     Public Sub Settings_files_save_open_and_save_on_exit()
         Dim folder_str As String = NewFolder()
         Dim set_str As String = Path.Combine(folder_str, "show.set")
-        Dim form As frmMain = OpenWindow()
+        Dim form As frmMain = OpenCaltaTix()
         form.TxtFtpHost.Text = "127.0.0.1:2121"
         form.txtFtpDir.Text = "live"
         form.txtFtpUser.Text = "alice"
@@ -68,14 +60,14 @@ Public Class CaltaTixWindowTests
         ' the settings in the window are saved on exit and come back at the next start
         form.txtFtpUser.Text = "carol"
         form.Close()
-        form = OpenWindow()
+        form = OpenCaltaTix()
         Assert.Equal("carol", form.txtFtpUser.Text)
         form.Close()
     End Sub
 
     <Fact>
     Public Sub Presets_fill_the_fields_and_the_combo_follows_the_values()
-        Dim form As frmMain = OpenWindow()
+        Dim form As frmMain = OpenCaltaTix()
         Try
             form.cboPreset.SelectedIndex = 0          ' Audio + images, SHQ (368 Kbps)
             Assert.True(form.chkJpg.Checked)
@@ -111,7 +103,7 @@ Public Class CaltaTixWindowTests
     <Fact>
     Public Sub Server_management_dialog_keeps_the_home_page_fields()
         Dim folder_str As String = NewFolder()
-        Dim form As frmMain = OpenWindow()
+        Dim form As frmMain = OpenCaltaTix()
         Try
             Dim manager As CManage = GetPrivate(form, "mManager_obj")
             Dim dialog As New frmManage With {.ServerManager = manager}
@@ -136,7 +128,7 @@ Public Class CaltaTixWindowTests
 
     <Fact>
     Public Sub Clocks_stopwatch_starts_stops_and_resets()
-        Dim form As frmMain = OpenWindow()
+        Dim form As frmMain = OpenCaltaTix()
         Try
             form.cmdTimerStartStop.PerformClick()
             Assert.True(form.ClockTimer.Counting)

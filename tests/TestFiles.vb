@@ -10,11 +10,16 @@ Public Module TestFiles
 
     ''' <summary>
     ''' The runner's test domain has no entry assembly, which the programs name their settings
-    ''' file after; running this assembly's empty Main makes it the entry assembly.
+    ''' file after, and a base folder without the closing separator that a program's own domain
+    ''' has. Running this assembly's empty Main makes it the entry assembly.
     ''' </summary>
     Public Sub UseAsEntryAssembly()
         If Reflection.Assembly.GetEntryAssembly() Is Nothing Then
             AppDomain.CurrentDomain.ExecuteAssembly(GetType(TestFiles).Assembly.Location)
+            ' the test itself holds a pool thread that a program's window thread would not
+            Threading.ThreadPool.SetMinThreads(16, 16)
+            Dim setup As AppDomainSetup = GetType(AppDomain).GetProperty("SetupInformationNoCopy", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(AppDomain.CurrentDomain)
+            setup.ApplicationBase = Path.GetDirectoryName(GetType(TestFiles).Assembly.Location) & Path.DirectorySeparatorChar
         End If
     End Sub
 
@@ -50,9 +55,18 @@ Public Module TestFiles
         Dim clock As Stopwatch = Stopwatch.StartNew()
         Do Until condition()
             If clock.ElapsedMilliseconds > timeout_ms Then Return False
+            Windows.Forms.Application.DoEvents()    ' the window's thread takes the events
             Threading.Thread.Sleep(20)
         Loop
         Return True
+    End Function
+
+    Public Function OpenCaltaTix() As CaltaTix.frmMain
+        UseAsEntryAssembly()
+        Dim form As New CaltaTix.frmMain
+        form.Show()
+        Windows.Forms.Application.DoEvents()
+        Return form
     End Function
 
 End Module

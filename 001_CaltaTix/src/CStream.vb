@@ -75,13 +75,13 @@ Friend Class CStreamPage
   End Property
 
   ' variable properties-------------------------------------------
-  Property PageType() As CaltaTix.CStreamPage.PageTypes
+  Property PageType() As CStreamPage.PageTypes
     Get
       clear_error()
 
       Return Me.mPageType_int
     End Get
-    Set(ByVal Value As CaltaTix.CStreamPage.PageTypes)
+    Set(ByVal Value As CStreamPage.PageTypes)
       clear_error()
 
       Me.mPageType_int = Value

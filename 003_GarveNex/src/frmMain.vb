@@ -58,7 +58,7 @@ Public Class frmMain
         Dim key_id As System.Guid
 
         Audio_obj = New CAudio(Me)
-        If Audio_obj.ErrorCode = 0 Then
+        If Audio_obj.ErrorCode <> 0 Then
             print_status(Audio_obj.ErrorStr)
         End If
         load_settings()
@@ -374,13 +374,13 @@ Public Class frmMain
 
     Private Sub process_download_message(ByVal id_event_int As Integer, ByVal text_str As String)
         Select Case id_event_int
-            Case CTransfer.EVENT_CONNECTING
+            Case CDownload.DownloadEvents.CONNECTING
                 print_status("connecting (" & text_str & ")")
-            Case CTransfer.EVENT_CONNECTED
+            Case CDownload.DownloadEvents.CONNECTED
                 print_status("connected")
             ' A disconnect from any cause tears down the ping and the demux and restores the
             ' buttons, which also ends transfer_in_progress.
-            Case CTransfer.EVENT_DISCONNECTED
+            Case CDownload.DownloadEvents.DISCONNECTED
                 print_status("disconnected (" & text_str & ")")
                 animate_buffering_progressbar(False)
                 If (mPing_obj IsNot Nothing) Then
@@ -393,12 +393,12 @@ Public Class frmMain
                 clear_broadcast_properties()
                 cmdStart.Enabled = True
                 cmdStop.Enabled = False
-            Case CTransfer.EVENT_RECEIVING_DATA
+            Case CDownload.DownloadEvents.RECEIVING_DATA
                 If Not mCancelTransfer_bool Then
                     sbpAverageSpeed.Text = mTransfer_obj.StatsAverageSpeed
                     sbpTotalTransfered.Text = mTransfer_obj.StatsTotalTransfered_lng
                 End If
-            Case CTransfer.EVENT_CONNECTION_TIMEOUT
+            Case CDownload.DownloadEvents.CONNECTION_TIMEOUT
                 print_status("synchronization lost (" & text_str & ")")
         End Select
     End Sub
@@ -419,12 +419,12 @@ Public Class frmMain
 
     Private Sub process_Demux_message(ByVal id_event_int As Integer, ByVal text_str As String)
         Select Case id_event_int
-            Case CDemux.DemuxEvents.demuxEventSynchronizing
+            Case CDemux.DemuxEvents.BUFFERING
                 print_status("Buffering...")
                 animate_buffering_progressbar(True)
-            Case CDemux.DemuxEvents.demuxEventNetworkCongestion
+            Case CDemux.DemuxEvents.LOW_BUFFER
                 print_status("Network congestion, buffering...")
-            Case CDemux.DemuxEvents.demuxEventPlaying
+            Case CDemux.DemuxEvents.RUNNING
                 print_status("Playing")
                 animate_buffering_progressbar(False)
                 ' The title stays over the display for audio-only sessions; it is hidden only when
@@ -450,7 +450,7 @@ Public Class frmMain
 
     Private Sub process_CodecJpg_message(ByVal id_event_int As Integer, ByVal text_str As String)
         Select Case id_event_int
-            Case CDemux.CodecEvents.Output
+            Case CDemux.CodecEvents.DATA_AVAILABLE
                 mCodecJpg_obj.Output()
         End Select
     End Sub
@@ -470,7 +470,7 @@ Public Class frmMain
 
     Private Sub process_CodecVorbis_message(ByVal id_event_int As Integer, ByVal text_str As String)
         Select Case id_event_int
-            Case CDemux.CodecEvents.Output
+            Case CDemux.CodecEvents.DATA_AVAILABLE
                 sbpMessage.Text = "Playing " & CType(text_str, String)
         End Select
     End Sub
@@ -784,7 +784,7 @@ Public Class frmMain
                 'try to create one codec per stream
                 mDemux_obj = New CDemux(mTransfer_obj)
                 If mDemux_obj.StartDemux Then
-                    mCodecJpg_obj = mDemux_obj.get_Codec("image/jpeg")
+                    mCodecJpg_obj = mDemux_obj.Codec("image/jpeg")
                     If mCodecJpg_obj IsNot Nothing Then
                         With lblCaption
                             .BackColor = Color.AliceBlue
@@ -803,7 +803,7 @@ Public Class frmMain
                         ShowImageScalingControls(False)
                     End If
 
-                    mCodecVorbis_obj = mDemux_obj.get_Codec("audio/vorbis")
+                    mCodecVorbis_obj = mDemux_obj.Codec("audio/vorbis")
                     If mCodecVorbis_obj IsNot Nothing Then
                         enable_audio_playback(is_audio_playback_enabled())
                         ' Audio starts paused while playback is muted.

@@ -11,7 +11,7 @@ static int is_open;
 static long packetno;
 static byte_queue pcm;
 
-void vorbdec_Close(void)
+static void vorbdec_Close_(void)
 {
     if (is_open) {
         vorbis_block_clear(&vb);
@@ -23,7 +23,7 @@ void vorbdec_Close(void)
     queue_free(&pcm);
 }
 
-int vorbdec_Open(int stereo, int rate, int nominal_bitrate)
+static int vorbdec_Open_(int stereo, int rate, int nominal_bitrate)
 {
     vorbis_info enc_vi;
     vorbis_dsp_state enc_vd;
@@ -31,7 +31,7 @@ int vorbdec_Open(int stereo, int rate, int nominal_bitrate)
     ogg_packet header[3];
     int i, ret;
 
-    vorbdec_Close();
+    vorbdec_Close_();
     ret = vorb_setup(&enc_vi, stereo, rate, nominal_bitrate);
     if (ret != 0) {
         vorbis_info_clear(&enc_vi);
@@ -61,7 +61,7 @@ int vorbdec_Open(int stereo, int rate, int nominal_bitrate)
     return 0;
 }
 
-int vorbdec_Input(unsigned char *data, int n)
+static int vorbdec_Input_(unsigned char *data, int n)
 {
     ogg_packet op;
     float **out;
@@ -92,12 +92,45 @@ int vorbdec_Input(unsigned char *data, int n)
     return 0;
 }
 
-int vorbdec_Get_pcm_length(void)
+static int vorbdec_Get_pcm_length_(void)
 {
     return (int)pcm.len;
 }
 
-void vorbdec_Get_pcm_data(unsigned char *dst, int n)
+static void vorbdec_Get_pcm_data_(unsigned char *dst, int n)
 {
     queue_take(&pcm, dst, n);
+}
+
+/* The entry points, each under the lock. */
+
+void vorbdec_Close(void)
+{
+    LOCKED(vorbdec_Close_());
+}
+
+int vorbdec_Open(int stereo, int rate, int nominal_bitrate)
+{
+    int r;
+    LOCKED(r = vorbdec_Open_(stereo, rate, nominal_bitrate));
+    return r;
+}
+
+int vorbdec_Input(unsigned char *data, int n)
+{
+    int r;
+    LOCKED(r = vorbdec_Input_(data, n));
+    return r;
+}
+
+int vorbdec_Get_pcm_length(void)
+{
+    int r;
+    LOCKED(r = vorbdec_Get_pcm_length_());
+    return r;
+}
+
+void vorbdec_Get_pcm_data(unsigned char *dst, int n)
+{
+    LOCKED(vorbdec_Get_pcm_data_(dst, n));
 }

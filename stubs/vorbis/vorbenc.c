@@ -24,7 +24,7 @@ static void drain(void)
     }
 }
 
-void vorbenc_Close(void)
+static void vorbenc_Close_(void)
 {
     if (is_open) {
         vorbis_block_clear(&vb);
@@ -36,10 +36,10 @@ void vorbenc_Close(void)
     queue_free(&packets);
 }
 
-int vorbenc_Open(int stereo, int rate, int nominal_bitrate)
+static int vorbenc_Open_(int stereo, int rate, int nominal_bitrate)
 {
     int ret;
-    vorbenc_Close();
+    vorbenc_Close_();
     ret = vorb_setup(&vi, stereo, rate, nominal_bitrate);
     if (ret != 0) {
         vorbis_info_clear(&vi);
@@ -52,7 +52,7 @@ int vorbenc_Open(int stereo, int rate, int nominal_bitrate)
     return 0;
 }
 
-void vorbenc_Input(const unsigned char *bytes, int n)
+static void vorbenc_Input_(const unsigned char *bytes, int n)
 {
     long frame = 2 * channels, frames, i;
     int c;
@@ -72,7 +72,7 @@ void vorbenc_Input(const unsigned char *bytes, int n)
     drain();
 }
 
-int vorbenc_Get_packet_length(void)
+static int vorbenc_Get_packet_length_(void)
 {
     long n;
     if (packets.len < (long)sizeof n) return 0;
@@ -80,10 +80,41 @@ int vorbenc_Get_packet_length(void)
     return (int)n;
 }
 
-void vorbenc_Get_packet_data(unsigned char *dst)
+static void vorbenc_Get_packet_data_(unsigned char *dst)
 {
-    long n = vorbenc_Get_packet_length();
+    long n = vorbenc_Get_packet_length_();
     if (n == 0) return;
     queue_take(&packets, NULL, sizeof n);
     queue_take(&packets, dst, n);
+}
+
+/* The entry points, each under the lock. */
+
+void vorbenc_Close(void)
+{
+    LOCKED(vorbenc_Close_());
+}
+
+int vorbenc_Open(int stereo, int rate, int nominal_bitrate)
+{
+    int r;
+    LOCKED(r = vorbenc_Open_(stereo, rate, nominal_bitrate));
+    return r;
+}
+
+void vorbenc_Input(const unsigned char *bytes, int n)
+{
+    LOCKED(vorbenc_Input_(bytes, n));
+}
+
+int vorbenc_Get_packet_length(void)
+{
+    int r;
+    LOCKED(r = vorbenc_Get_packet_length_());
+    return r;
+}
+
+void vorbenc_Get_packet_data(unsigned char *dst)
+{
+    LOCKED(vorbenc_Get_packet_data_(dst));
 }

@@ -3,7 +3,13 @@
  * packets from it, since no headers travel with the pages. */
 #include <stdlib.h>
 #include <string.h>
+#include <pthread.h>
 #include <vorbis/vorbisenc.h>
+
+/* The callers' threads may close the library while another thread is inside it: every entry
+ * point holds this lock. */
+static pthread_mutex_t lock = PTHREAD_MUTEX_INITIALIZER;
+#define LOCKED(body) do { pthread_mutex_lock(&lock); body; pthread_mutex_unlock(&lock); } while (0)
 
 static int vorb_setup(vorbis_info *vi, int stereo, int rate, int nominal_bitrate)
 {
