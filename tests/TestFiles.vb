@@ -61,6 +61,14 @@ Public Module TestFiles
         Return True
     End Function
 
+    Public Function OpenGarveNex() As GarveNex.frmMain
+        UseAsEntryAssembly()
+        Dim form As New GarveNex.frmMain
+        form.Show()
+        Windows.Forms.Application.DoEvents()
+        Return form
+    End Function
+
     Public Function OpenCaltaTix() As CaltaTix.frmMain
         UseAsEntryAssembly()
         Dim form As New CaltaTix.frmMain

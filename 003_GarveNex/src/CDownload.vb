@@ -233,6 +233,10 @@ Friend Class CDownload
                     ' a page being written, or a page under another session key
                     error_str = "invalid page " & file_str & ": " & page_obj.ErrorStr
                     wait_bool = True
+                ElseIf page_obj.PageType = CStreamPage.PageTypes.ENDPAGE Then
+                    ' an END page carries no page number
+                    error_str = "end of broadcast"
+                    Exit Do
                 ElseIf page_obj.Pagenum < pagenum_int Then
                     error_str = ""
                     failures_int = 0
@@ -251,17 +255,13 @@ Friend Class CDownload
                     failures_int = 0
                     polls_int = 0
                     mStatsTotalTransfered_lng += data_byt.Length
-                    Select Case page_obj.PageType
-                        Case CStreamPage.PageTypes.ENDPAGE
-                            error_str = "end of broadcast"
-                            Exit Do
-                        Case CStreamPage.PageTypes.DATAPAGE
-                            mStatsAverageSpeed_obj.Add(page_obj.UnpackedDataLength / Math.Max(0.001, Now.Subtract(last_page_dat).TotalSeconds))
-                            last_page_dat = Now
-                            mPage_obj = page_obj
-                            RaiseEvent DownloadEvent(DownloadEvents.PAGE_RECEIVED, CStr(pagenum_int))
-                            RaiseEvent DownloadEvent(DownloadEvents.RECEIVING_DATA, CStr(pagenum_int))
-                    End Select
+                    If page_obj.PageType = CStreamPage.PageTypes.DATAPAGE Then
+                        mStatsAverageSpeed_obj.Add(page_obj.UnpackedDataLength / Math.Max(0.001, Now.Subtract(last_page_dat).TotalSeconds))
+                        last_page_dat = Now
+                        mPage_obj = page_obj
+                        RaiseEvent DownloadEvent(DownloadEvents.PAGE_RECEIVED, CStr(pagenum_int))
+                        RaiseEvent DownloadEvent(DownloadEvents.RECEIVING_DATA, CStr(pagenum_int))
+                    End If
                     file_str = Trim(page_obj.NextFile)
                     pagenum_int += 1
                 End If
