@@ -265,6 +265,29 @@ Public Class CaltaTixBroadcastTests
     End Sub
 
     <Fact>
+    Public Sub Tuner_reports_the_end_when_the_broadcast_stops()
+        Dim form As frmMain = Window(3)
+        Assert.True(Started(form), Status())
+        Dim http As Process = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m http.server 8094 --bind 127.0.0.1 -d " & mSite_str) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+        http.BeginErrorReadLine()
+        Dim tuner As GarveNex.frmMain = Nothing
+        Try
+            Threading.Thread.Sleep(1000)
+            tuner = OpenGarveNex()
+            tuner.txtSessionKey.Text = ""
+            tuner.txtUrl.Text = "127.0.0.1:8094/live"
+            tuner.cmdStart.PerformClick()
+            Dim tuner_status As Func(Of String) = Function() String.Join(vbLf, tuner.lstStatus.Items.Cast(Of Object).Select(Function(o) o.ToString))
+            Assert.True(WaitFor(Function() tuner_status().Contains(vbTab & "Playing"), 60000), tuner_status())
+            form.mnuCommandStop.PerformClick()
+            Assert.True(WaitFor(Function() tuner_status().Contains("disconnected (end of broadcast)") AndAlso tuner.cmdStart.Enabled, 60000), tuner_status())
+        Finally
+            If tuner IsNot Nothing Then tuner.Close()
+            http.Kill()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Session_key_from_a_settings_file_encrypts_the_page_headers()
         Dim form As frmMain = Window(3)
         Dim set_str As String = Path.Combine(NewFolder(), "key.set")
