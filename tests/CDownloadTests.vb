@@ -16,15 +16,7 @@ Public Class CDownloadTests
     Public Sub New()
         mHttp_obj = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m http.server 8089 --bind 127.0.0.1 -d " & mSite_str) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
         mHttp_obj.BeginErrorReadLine()
-        Assert.True(WaitFor(Function()
-                                Try
-                                    Using client As New Net.Sockets.TcpClient("127.0.0.1", 8089)
-                                        Return True
-                                    End Using
-                                Catch ex As Exception
-                                    Return False
-                                End Try
-                            End Function, 10000))
+        Assert.True(WaitFor(Function() Listening(8089), 10000))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -32,15 +32,7 @@ Public Class CaltaTixBroadcastTests
         AddHandler mFtp_obj.ErrorDataReceived, Sub(s, e)
                                                End Sub
         mFtp_obj.BeginErrorReadLine()
-        Assert.True(WaitFor(Function()
-                                Try
-                                    Using client As New Net.Sockets.TcpClient("127.0.0.1", 2121)
-                                        Return True
-                                    End Using
-                                Catch ex As Exception
-                                    Return False
-                                End Try
-                            End Function, 10000))
+        Assert.True(WaitFor(Function() Listening(2121), 10000))
     End Sub
 
     Private Sub StopFtp()

@@ -61,6 +61,17 @@ Public Module TestFiles
         Return True
     End Function
 
+    ''' <summary>Whether a server takes connections on 127.0.0.1 at the port.</summary>
+    Public Function Listening(ByVal port_int As Integer) As Boolean
+        Try
+            Using client As New Net.Sockets.TcpClient("127.0.0.1", port_int)
+                Return True
+            End Using
+        Catch ex As Net.Sockets.SocketException
+            Return False
+        End Try
+    End Function
+
     Public Function OpenGarveNex() As GarveNex.frmMain
         UseAsEntryAssembly()
         Dim form As New GarveNex.frmMain
