@@ -6,7 +6,7 @@ for lib in vorbenc vorbdec; do    # the native Vorbis stand-ins, copied next to 
     gcc -shared -fPIC -O2 -o stubs/vorbis/lib$lib.so stubs/vorbis/$lib.c -lvorbisenc -lvorbis -logg -lm || exit 1
 done
 dotnet build all.slnx -nologo -v q || exit 1
-runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
+runner="$(dotnet nuget locals global-packages -l | sed "s/^global-packages: //")xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 export MONO_IOMAP=all HOME="$(mktemp -d)"    # tests keep their registry values apart
 cd tests/bin/Debug/net48
 xvfb-run -a mono "$runner" Tests.exe -noshadow | tee /tmp/xunit.log
