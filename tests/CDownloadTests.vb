@@ -14,8 +14,7 @@ Public Class CDownloadTests
     Private ReadOnly mPages As New Concurrent.ConcurrentQueue(Of Integer)
 
     Public Sub New()
-        mHttp_obj = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m http.server 8089 --bind 127.0.0.1 -d " & mSite_str) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-        mHttp_obj.BeginErrorReadLine()
+        mHttp_obj = StartProcess("/usr/bin/python3", "-m http.server 8089 --bind 127.0.0.1 -d " & mSite_str)
         Assert.True(WaitFor(Function() Listening(8089), 10000))
     End Sub
 

@@ -28,10 +28,7 @@ Public Class CaltaTixBroadcastTests
     End Sub
 
     Private Sub StartFtp()
-        mFtp_obj = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p 2121 -w -u user -P pass -d " & mSite_str) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-        AddHandler mFtp_obj.ErrorDataReceived, Sub(s, e)
-                                               End Sub
-        mFtp_obj.BeginErrorReadLine()
+        mFtp_obj = StartProcess("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p 2121 -w -u user -P pass -d " & mSite_str)
         Assert.True(WaitFor(Function() Listening(2121), 10000))
     End Sub
 
@@ -260,8 +257,7 @@ Public Class CaltaTixBroadcastTests
     Public Sub Tuner_reports_the_end_when_the_broadcast_stops()
         Dim form As frmMain = Window(3)
         Assert.True(Started(form), Status())
-        Dim http As Process = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m http.server 8094 --bind 127.0.0.1 -d " & mSite_str) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-        http.BeginErrorReadLine()
+        Dim http As Process = StartProcess("/usr/bin/python3", "-m http.server 8094 --bind 127.0.0.1 -d " & mSite_str)
         Dim tuner As GarveNex.frmMain = Nothing
         Try
             Threading.Thread.Sleep(1000)

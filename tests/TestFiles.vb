@@ -72,20 +72,28 @@ Public Module TestFiles
         End Try
     End Function
 
-    Public Function OpenGarveNex() As GarveNex.frmMain
+    ''' <summary>A program (or server) in its own process, its output read and dropped.</summary>
+    Public Function StartProcess(ByVal file_str As String, ByVal args_str As String) As Process
+        Dim process_obj As Process = Process.Start(New ProcessStartInfo(file_str, args_str) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
+        process_obj.BeginOutputReadLine()
+        process_obj.BeginErrorReadLine()
+        Return process_obj
+    End Function
+
+    Private Function OpenWindow(Of T As {Windows.Forms.Form, New})() As T
         UseAsEntryAssembly()
-        Dim form As New GarveNex.frmMain
+        Dim form As New T
         form.Show()
         Windows.Forms.Application.DoEvents()
         Return form
     End Function
 
+    Public Function OpenGarveNex() As GarveNex.frmMain
+        Return OpenWindow(Of GarveNex.frmMain)()
+    End Function
+
     Public Function OpenCaltaTix() As CaltaTix.frmMain
-        UseAsEntryAssembly()
-        Dim form As New CaltaTix.frmMain
-        form.Show()
-        Windows.Forms.Application.DoEvents()
-        Return form
+        Return OpenWindow(Of CaltaTix.frmMain)()
     End Function
 
 End Module

@@ -43,9 +43,7 @@ Public Class LiveBroadcast
     End Sub
 
     Public Function Start(ByVal file_str As String, ByVal args_str As String) As Process
-        Dim process_obj As Process = Process.Start(New ProcessStartInfo(file_str, args_str) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
-        process_obj.BeginOutputReadLine()
-        process_obj.BeginErrorReadLine()
+        Dim process_obj As Process = StartProcess(file_str, args_str)
         mProcesses.Add(process_obj)
         Threading.Thread.Sleep(1000)
         Return process_obj
