@@ -26,7 +26,8 @@ Public Class CDownloadTests
     Private Sub WritePage(ByVal pagenum_int As Integer, ByVal type As CStreamPage.PageTypes, Optional ByVal key_str As String = "")
         Dim page As CStreamPage
         If type = CStreamPage.PageTypes.DATAPAGE Then
-            Dim data_byt() As Byte = BitConverter.GetBytes(pagenum_int)
+            Dim data_byt(2047) As Byte                        ' the index's DataSize, its page number at the end
+            BitConverter.GetBytes(pagenum_int).CopyTo(data_byt, 2044)
             page = New CStreamPage(data_byt, data_byt.Length, data_byt.Length)
         Else
             page = New CStreamPage With {.PageType = type}
@@ -91,7 +92,15 @@ Public Class CDownloadTests
         Assert.True(download.StatsTotalTransfered_lng >= 0)
         Assert.Contains(mEvents, Function(e) e.StartsWith("RECEIVING_DATA"))
 
-        WritePage(18, CStreamPage.PageTypes.ENDPAGE)
+        ' live pages of 2048 bytes a second: the speed figure is the index's 16 kbps, the backlog left out
+        For p As Integer = 18 To 26
+            Threading.Thread.Sleep(1000)
+            WritePage(p, CStreamPage.PageTypes.DATAPAGE)
+        Next
+        Assert.True(WaitFor(Function() mPages.Count = 16, 10000))
+        Assert.InRange(download.StatsAverageSpeed, 12.0!, 21.0!)
+
+        WritePage(27, CStreamPage.PageTypes.ENDPAGE)
         Assert.True(WaitFor(Function() mEvents.Contains("DISCONNECTED end of broadcast"), 10000), String.Join("|", mEvents))
         Assert.Single(mEvents.Where(Function(e) e.StartsWith("DISCONNECTED")))
     End Sub
@@ -105,6 +114,8 @@ Public Class CDownloadTests
         WriteIndex(11)
         Assert.True(download.Connect(Host(), 5000))
         Assert.True(WaitFor(Function() mEvents.Any(Function(e) e.StartsWith("CONNECTION_TIMEOUT")), 10000), String.Join("|", mEvents))
+        File.Delete(Path.Combine(mSite_str, "index.xml"))      ' a failed read of the index is tried again
+        Threading.Thread.Sleep(600)
         WriteIndex(0)
         Assert.True(WaitFor(Function() mEvents.Contains("DISCONNECTED end of broadcast"), 15000), String.Join("|", mEvents))
     End Sub

@@ -108,8 +108,8 @@ Friend Class CDownload
     End Property
 
     ''' <summary>
-    ''' kbps over the last ring of data pages, as CUpload averages them; 0 until half of that
-    ''' window has been received.
+    ''' kbps over the last ring of data pages that the reader waited for, as CUpload averages
+    ''' them; 0 until half of that window has been received.
     ''' </summary>
     Public ReadOnly Property StatsAverageSpeed() As Single
         Get
@@ -217,7 +217,7 @@ Friend Class CDownload
         Dim page_size_int As Integer = CStreamPage.PageLength(mIndex_obj.DataSize)
         Dim failures_int As Integer = 0
         Dim polls_int As Integer = 0
-        Dim last_page_dat As Date = Now
+        Dim last_page_dat As Date                         ' the last data page that the reader waited for
         Dim error_str As String = ""
 
         Do Until mQuitting_bool
@@ -243,27 +243,33 @@ Friend Class CDownload
                     wait_bool = True
                 ElseIf page_obj.Pagenum > pagenum_int Then
                     RaiseEvent DownloadEvent(DownloadEvents.CONNECTION_TIMEOUT, "page " & pagenum_int & " overwritten")
-                    If Not read_index(error_str) Then Exit Do
-                    If mIndex_obj.FirstPage = CStreamIndex.LAST_PAGE_TOKEN Then
-                        error_str = "end of broadcast"
-                        Exit Do
+                    ' a failed index read is tried again with the overwritten page, after the pause
+                    error_str = ""
+                    If read_index(error_str) Then
+                        If mIndex_obj.FirstPage = CStreamIndex.LAST_PAGE_TOKEN Then
+                            error_str = "end of broadcast"
+                            Exit Do
+                        End If
+                        failures_int = 0
+                        file_str = mIndex_obj.FirstPage
+                        pagenum_int = mIndex_obj.FirstPageNumber
                     End If
-                    file_str = mIndex_obj.FirstPage
-                    pagenum_int = mIndex_obj.FirstPageNumber
-                    Continue Do
+                    wait_bool = True
                 Else
                     failures_int = 0
-                    polls_int = 0
                     mStatsTotalTransfered_lng += data_byt.Length
                     If page_obj.PageType = CStreamPage.PageTypes.DATAPAGE Then
-                        mStatsAverageSpeed_obj.Add(page_obj.UnpackedDataLength / Math.Max(0.001, Now.Subtract(last_page_dat).TotalSeconds))
-                        last_page_dat = Now
+                        ' Pages come at the broadcast's pace only once the reader waits for them: the
+                        ' backlog behind the index comes at once and is left out of the speed.
+                        If polls_int > 0 AndAlso last_page_dat <> Nothing Then mStatsAverageSpeed_obj.Add(page_obj.UnpackedDataLength / Math.Max(0.001, Now.Subtract(last_page_dat).TotalSeconds))
+                        last_page_dat = If(polls_int > 0, Now, Nothing)
                         mPage_obj = page_obj
                         RaiseEvent DownloadEvent(DownloadEvents.PAGE_RECEIVED, CStr(pagenum_int))
                         RaiseEvent DownloadEvent(DownloadEvents.RECEIVING_DATA, CStr(pagenum_int))
                     End If
                     file_str = Trim(page_obj.NextFile)
                     pagenum_int += 1
+                    polls_int = 0
                 End If
             End If
 
