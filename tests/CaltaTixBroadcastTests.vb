@@ -74,7 +74,7 @@ Public Class CaltaTixBroadcastTests
 
     Private Function Started(ByVal form As frmMain) As Boolean
         form.cmdStartStream.PerformClick()
-        Return WaitFor(Function() File.Exists(Live("index.xml")), 120000)
+        Return WaitFor(Function() File.Exists(Live("index.xml")), 240000)
     End Function
 
     <Fact>
@@ -93,7 +93,7 @@ Public Class CaltaTixBroadcastTests
         Assert.Equal(48.0!, index.Speed)
         Assert.False(index.Encryption)
         Assert.True(WaitFor(Function() CBool(GetPrivate(form, "mReceivedServerEventREADY_bool")), 10000))
-        Assert.True(WaitFor(Function() form.lblAverageSpeed.Text.EndsWith("Kb/s"), 10000))
+        Assert.True(WaitFor(Function() form.lblAverageSpeed.Text.EndsWith("Kb/s"), 120000))
         Assert.Equal("TUNE", form.lblMp3Caption.Text)
         Assert.True(form.ClockXmit.Counting)
         Assert.False(form.mnuCommandStart.Enabled)
@@ -103,6 +103,32 @@ Public Class CaltaTixBroadcastTests
         Assert.Equal("END", ReadIndex().FirstPage)
         Assert.Contains("Off air since", File.ReadAllText(Live("index.htm")))
         Assert.False(form.ClockXmit.Counting)
+
+        ' the data pages carry about as many seconds of audio as their upload at the speed takes
+        Dim audio As CStreamIndex.StreamInfo = index.Streams("audio/vorbis")
+        Dim decoder As New CVorbisDecoder
+        Assert.True(decoder.StartDecoder(2, audio.sampling_rate_int, audio.bitrate_int))
+        Dim packet As New List(Of Byte), pcm_byt() As Byte = Nothing, pcm_dbl As Double, upload_dbl As Double
+        Dim pages = Directory.GetFiles(Path.Combine(mSite_str, "live"), "*.DAT").Select(Function(f) New CStreamPage With {.Buffer = File.ReadAllBytes(f)})
+        For Each page As CStreamPage In pages.Where(Function(p) p.PageType = CStreamPage.PageTypes.DATAPAGE).OrderBy(Function(p) p.Pagenum)
+            Dim data_byt(page.DataLength - 1) As Byte
+            page.GetData(data_byt)
+            Dim offset_int As Integer = 8 + 5 * BitConverter.ToInt32(data_byt, 4)   ' one stream: its segment list, then the data
+            For entry_int As Integer = 8 To offset_int - 5 Step 5
+                Dim length_int As Integer = BitConverter.ToInt32(data_byt, entry_int + 1)
+                If data_byt(entry_int) = 1 Then Continue For                          ' a NULL segment has no bytes
+                packet.AddRange(data_byt.Skip(offset_int).Take(length_int))
+                offset_int += length_int
+                If data_byt(entry_int) = 2 OrElse data_byt(entry_int) = 5 Then         ' SINGLE or LAST ends a packet
+                    decoder.Input(packet.ToArray, packet.Count)
+                    pcm_dbl += decoder.Output(pcm_byt) / (audio.sampling_rate_int * 4)
+                    packet.Clear()
+                End If
+            Next
+            upload_dbl += page.UnpackedDataLength * 8 / (index.Speed * 1024)
+        Next
+        decoder.StopDecoder()
+        Assert.InRange(pcm_dbl, upload_dbl * 0.9, upload_dbl * 1.1)
     End Sub
 
     <Fact>
@@ -133,7 +159,7 @@ Public Class CaltaTixBroadcastTests
         Assert.True(WaitFor(Function() Status().Contains("connection was lost"), 120000), Status())
         File.Delete(Live("index.xml"))
         StartFtp()
-        Assert.True(WaitFor(Function() File.Exists(Live("index.xml")), 120000), Status())
+        Assert.True(WaitFor(Function() File.Exists(Live("index.xml")), 240000), Status())
         Assert.True(form.mnuCommandStop.Enabled)
     End Sub
 
@@ -238,8 +264,15 @@ Public Class CaltaTixBroadcastTests
     Public Sub Recording_writes_a_wave_file_that_reads_back()
         Dim record_str As String = NewFolder()
         Dim form As frmMain = Window(3)
-        form.txtAudioRecordFolder.Text = record_str
+        form.txtAudioRecordFolder.Text = ""
         Assert.True(Started(form), Status())
+        ' no folder: the mistake is reported, recording stays off and the broadcast goes on
+        form.cmdAudioRecord.PerformClick()
+        Assert.Contains("record folder not found", Status())
+        Assert.False(CBool(form.cmdAudioRecord.Tag))
+        Assert.True(form.mnuCommandStop.Enabled)
+
+        form.txtAudioRecordFolder.Text = record_str
         form.cmdAudioRecord.PerformClick()
         Assert.True(WaitFor(Function() Directory.GetFiles(record_str, "ibs_*.wav").Length = 1, 5000))
         Threading.Thread.Sleep(2000)

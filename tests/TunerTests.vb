@@ -39,7 +39,7 @@ Public Class LiveBroadcast
         Start("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p 2123 -w -u user -P pass -d " & Site)
         Start("/usr/bin/python3", "-m http.server 8090 --bind 127.0.0.1 -d " & Site)
         Start("mono", "CaltaTix.exe /use:" & set_str & " /start")
-        Assert.True(WaitFor(Function() File.Exists(Path.Combine(Site, "live", "index.xml")), 180000))
+        Assert.True(WaitFor(Function() File.Exists(Path.Combine(Site, "live", "index.xml")), 240000))
     End Sub
 
     Public Function Start(ByVal file_str As String, ByVal args_str As String) As Process

@@ -246,10 +246,9 @@ Friend Class CodecVorbis
         Else 'starting
           Me.clear_error()
 
-          ' The file name uses local time to the second.
-          Dim file_path_str As String = Path.Combine(Me.mRecordFolder_str, "ibs_" & Format(Now(), "yyyy-MM-dd_HH-mm-ss") & ".wav")
-          Me.mRecord_bool = CommonServer.Audio_obj.OpenOutputFile(file_path_str, _
-            Me.mAdapter_obj.SamplingRate)
+          ' The file name uses local time to the second. With no valid folder yet, nothing opens.
+          Me.mRecord_bool = Me.mRecordFolder_str IsNot Nothing AndAlso CommonServer.Audio_obj.OpenOutputFile( _
+            Path.Combine(Me.mRecordFolder_str, "ibs_" & Format(Now(), "yyyy-MM-dd_HH-mm-ss") & ".wav"), Me.mAdapter_obj.SamplingRate)
           If Me.mRecord_bool Then
             RaiseEvent CodecEvent(CodecEvents.AUDIO_RECORD_ON, "start recording")
           Else

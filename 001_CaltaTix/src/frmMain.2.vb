@@ -373,10 +373,10 @@ Partial Public Class frmMain
                         set_UI_recording(False)
                     Else
                         ' The folder is set before Record is switched on, so recording starts with
-                        ' the folder currently typed in.
+                        ' the folder currently typed in; a recording that fails turns the button off.
                         .RecordFolder = Trim(txtAudioRecordFolder.Text)
-                        .Record = True
                         set_UI_recording(True)
+                        .Record = True
                     End If
                 End With
             End If

@@ -1,6 +1,7 @@
 /* Stand-in for the author's native Vorbis wrappers (libvorbenc, libvorbdec), which cannot be had
  * here. The one encoder setup that both libraries use: the decoder rebuilds the stream's header
- * packets from it, since no headers travel with the pages. */
+ * packets from it, since no headers travel with the pages. It holds the bitrate (min = nominal =
+ * max): the mux fills pages by bytes, so the audio keeps time only at that bitrate. */
 #include <stdlib.h>
 #include <string.h>
 #include <pthread.h>
@@ -14,7 +15,7 @@ static pthread_mutex_t lock = PTHREAD_MUTEX_INITIALIZER;
 static int vorb_setup(vorbis_info *vi, int stereo, int rate, int nominal_bitrate)
 {
     vorbis_info_init(vi);
-    return vorbis_encode_init(vi, stereo ? 2 : 1, rate, -1, nominal_bitrate, -1);
+    return vorbis_encode_init(vi, stereo ? 2 : 1, rate, nominal_bitrate, nominal_bitrate, nominal_bitrate);
 }
 
 /* A growing byte queue: append at the end, take from the front. */
