@@ -113,15 +113,18 @@ Public Class CaltaTixBroadcastTests
         For Each page As CStreamPage In pages.Where(Function(p) p.PageType = CStreamPage.PageTypes.DATAPAGE).OrderBy(Function(p) p.Pagenum)
             Dim data_byt(page.DataLength - 1) As Byte
             page.GetData(data_byt)
-            Dim offset_int As Integer = 8 + 5 * BitConverter.ToInt32(data_byt, 4)   ' one stream: its segment list, then the data
-            For entry_int As Integer = 8 To offset_int - 5 Step 5
-                Dim length_int As Integer = BitConverter.ToInt32(data_byt, entry_int + 1)
-                If data_byt(entry_int) = 1 Then Continue For                          ' a NULL segment has no bytes
+            ' one stream: its count of segments, its segment list, then the data
+            Dim list_int As Integer = sizeof_streams_count + sizeof_segments_count
+            Dim offset_int As Integer = list_int + sizeof_seg_descriptor * BitConverter.ToInt32(data_byt, sizeof_streams_count)
+            For entry_int As Integer = list_int To offset_int - sizeof_seg_descriptor Step sizeof_seg_descriptor
+                Dim type As Seg_types = CType(data_byt(entry_int), Seg_types)
+                If type = Seg_types.NULLSEG Then Continue For                          ' a NULL segment has no bytes
+                Dim length_int As Integer = BitConverter.ToInt32(data_byt, entry_int + sizeof_seg_type)
                 packet.AddRange(data_byt.Skip(offset_int).Take(length_int))
                 offset_int += length_int
-                If data_byt(entry_int) = 2 OrElse data_byt(entry_int) = 5 Then         ' SINGLE or LAST ends a packet
+                If type = Seg_types.SINGLEDATASEG OrElse type = Seg_types.LASTDATASEG Then
                     decoder.Input(packet.ToArray, packet.Count)
-                    pcm_dbl += decoder.Output(pcm_byt) / (audio.sampling_rate_int * 4)
+                    pcm_dbl += decoder.Output(pcm_byt) / (audio.sampling_rate_int * AUDIO_CHANNELS * BYTES_PER_SAMPLE)
                     packet.Clear()
                 End If
             Next
