@@ -251,6 +251,7 @@ Friend Class CDownload
                             Exit Do
                         End If
                         failures_int = 0
+                        last_page_dat = Nothing                   ' the pages behind the new index are a backlog
                         file_str = mIndex_obj.FirstPage
                         pagenum_int = mIndex_obj.FirstPageNumber
                     End If
