@@ -68,7 +68,11 @@ Public Class CaltaTixBroadcastTests
 
     Private Function ReadIndex() As CStreamIndex
         Dim index As New CStreamIndex
-        index.Xml = File.ReadAllText(Live("index.xml"))
+        ' the FTP server writes the file as its upload comes in, so a read may find it half-written
+        WaitFor(Function()
+                    index.Xml = File.ReadAllText(Live("index.xml"))
+                    Return index.ErrorCode = 0
+                End Function, 10000)
         Return index
     End Function
 

@@ -455,8 +455,10 @@ Friend Class CodecVorbis
     Static level_index_int As Integer = 0
     Static levels_sng() As Single = New Single(1) {}
 
-    'compute the how many bytes to skip for downsampling
-    Dim total_bytes_to_skip_int As Integer = Me.mAdapter_obj.SamplingRate * _
+    'compute the how many bytes to skip for downsampling; a stop on the mux thread may dispose the codec meanwhile
+    Dim adapter_obj As CMuxInput = Me.mAdapter_obj
+    If adapter_obj Is Nothing Then Return False
+    Dim total_bytes_to_skip_int As Integer = adapter_obj.SamplingRate * _
       2 * LEVEL_SAMPLING_INTERVAL / 1000
     ' An even count before doubling makes the step a multiple of 4 bytes, so every window starts
     ' on a frame boundary. At 22050 Hz, 2205 becomes 2204 and the window is 4408 bytes.
@@ -468,7 +470,8 @@ Friend Class CodecVorbis
     'return the last available level
     out_left_level_sng = levels_sng(0)
     out_right_level_sng = levels_sng(1)
-    'Now process the last VU buffer
+    'Now process the last VU buffer; the encoding thread may swap the buffer meanwhile
+    Dim data_byt() As Byte = Me.mResampled_data_byt
     If Me.mResampled_data_ready_bool Then
       ' resample_pcm sets this flag for each new buffer, so the window restarts at its
       ' beginning.
@@ -489,13 +492,13 @@ Friend Class CodecVorbis
         Dim bytes_to_read_int As Integer = level_index_int + total_bytes_to_skip_int - 1
         ' Clamping to the last byte and then backing off 4 keeps ToInt16 inside the array, since
         ' it reads two bytes from its start index.
-        If bytes_to_read_int > UBound(Me.mResampled_data_byt) Then bytes_to_read_int = UBound(Me.mResampled_data_byt)
+        If bytes_to_read_int > UBound(data_byt) Then bytes_to_read_int = UBound(data_byt)
         'align to beginning of sample
         bytes_to_read_int = bytes_to_read_int - 4
         ' Stepping by 4 visits one 16-bit sample per stereo frame. Left is at offset 0 and right
         ' at offset 2 in each frame.
         For i_int = level_index_int To bytes_to_read_int Step 4
-          ch_int = BitConverter.ToInt16(Me.mResampled_data_byt, i_int)
+          ch_int = BitConverter.ToInt16(data_byt, i_int)
           ch_int = Math.Abs(ch_int)
           If ch_int > maxLevel Then maxLevel = ch_int
         Next
@@ -505,11 +508,11 @@ Friend Class CodecVorbis
         '       Process right channel
         maxLevel = 0
         bytes_to_read_int = level_index_int + total_bytes_to_skip_int + 2 - 1
-        If bytes_to_read_int > UBound(Me.mResampled_data_byt) Then bytes_to_read_int = UBound(Me.mResampled_data_byt)
+        If bytes_to_read_int > UBound(data_byt) Then bytes_to_read_int = UBound(data_byt)
         'align to beginning of sample
         bytes_to_read_int = bytes_to_read_int - 4
         For i_int = level_index_int + 2 To bytes_to_read_int Step 4
-          ch_int = BitConverter.ToInt16(Me.mResampled_data_byt, i_int)
+          ch_int = BitConverter.ToInt16(data_byt, i_int)
           ch_int = Math.Abs(ch_int)
           If ch_int > maxLevel Then maxLevel = ch_int
         Next
