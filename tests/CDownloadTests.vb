@@ -42,8 +42,8 @@ Public Class CDownloadTests
         Return Format((pagenum_int - 1) Mod RING + 1, "00000000") & ".DAT"
     End Function
 
-    Private Sub WriteIndex(ByVal pagenum_int As Integer, Optional ByVal crypt_bool As Boolean = False)
-        Dim index As New CStreamIndex With {.Title = "Test radio", .Speed = 16, .DataSize = 2048, .ServerFilesCount = RING, .Encryption = crypt_bool, .CompCode = "abc"}
+    Private Sub WriteIndex(ByVal pagenum_int As Integer, Optional ByVal crypt_bool As Boolean = False, Optional ByVal streams As Collection = Nothing)
+        Dim index As New CStreamIndex With {.Title = "Test radio", .Speed = 16, .DataSize = 2048, .ServerFilesCount = RING, .Encryption = crypt_bool, .CompCode = "abc", .Streams = streams}
         index.FirstPage = If(pagenum_int = 0, "END", SlotName(pagenum_int))
         index.FirstPageNumber = pagenum_int
         File.WriteAllText(Path.Combine(mSite_str, "index.xml"), index.Xml)
@@ -118,6 +118,29 @@ Public Class CDownloadTests
         Threading.Thread.Sleep(600)
         WriteIndex(0)
         Assert.True(WaitFor(Function() mEvents.Contains("DISCONNECTED end of broadcast"), 15000), String.Join("|", mEvents))
+    End Sub
+
+    <Fact>
+    Public Sub Demux_takes_two_streams_and_the_end_stops_their_codecs()
+        WriteRing()
+        Dim streams As New Collection
+        For Each type_str As String In {"image/jpeg", "audio/vorbis", "text/plain"}     ' one more than the tuner plays
+            streams.Add(New CStreamIndex.StreamInfo With {.media_type_str = type_str, .bandwidth_sng = 32, .sampling_rate_int = 22050, .bitrate_int = 30976})
+        Next
+        WriteIndex(RING - (RING - 1) \ 3, False, streams)
+        CommonTuner.Audio_obj = New CAudio(New Windows.Forms.Form)
+        Dim download As CDownload = NewDownload("")
+        Assert.True(download.Connect(Host(), 5000))
+        Dim demux As New CDemux(download)
+        Assert.True(demux.StartDemux())
+        Assert.NotNull(demux.Codec("audio/vorbis"))
+        Dim playback As DSoundLib.CPlayback = GetPrivate(CommonTuner.Audio_obj, "mPlayback_obj")
+        Assert.NotEqual(DSoundLib.CPlayback.Stream_Status.STOPPED, playback.Status)
+
+        WritePage(17, CStreamPage.PageTypes.ENDPAGE)
+        Assert.True(WaitFor(Function() mEvents.Contains("DISCONNECTED end of broadcast"), 10000), String.Join("|", mEvents))
+        Assert.True(WaitFor(Function() CBool(GetPrivate(demux.Codec("image/jpeg"), "mQuitting_bool")), 5000))
+        Assert.Equal(DSoundLib.CPlayback.Stream_Status.STOPPED, playback.Status)
     End Sub
 
     <Fact>

@@ -115,6 +115,7 @@ Public Class CaltaTixBroadcastTests
         Dim packet As New List(Of Byte), pcm_byt() As Byte = Nothing, pcm_dbl As Double, upload_dbl As Double
         Dim pages = Directory.GetFiles(Path.Combine(mSite_str, "live"), "*.DAT").Select(Function(f) New CStreamPage With {.Buffer = File.ReadAllBytes(f)})
         For Each page As CStreamPage In pages.Where(Function(p) p.PageType = CStreamPage.PageTypes.DATAPAGE).OrderBy(Function(p) p.Pagenum)
+            Assert.InRange(page.UnpackedDataLength, index.DataSize * 0.95, index.DataSize)   ' a page is queued once full
             Dim data_byt(page.DataLength - 1) As Byte
             page.GetData(data_byt)
             ' one stream: its count of segments, its segment list, then the data
@@ -156,6 +157,17 @@ Public Class CaltaTixBroadcastTests
         Assert.True(WaitFor(Function() Status().Contains("start failed"), 15000), Status())
         Assert.True(WaitFor(Function() form.mnuCommandStart.Enabled, 15000))
         Assert.Empty(Directory.GetFiles(Path.Combine(mSite_str, "live"), "*.DAT"))
+
+        ' a stop while a retry of the connection is pending drops the retry
+        form.chkOptFtpRetryEnabled.Checked = True
+        form.TxtFtpHost.Text = "127.0.0.1:2"
+        form.cmdStartStream.PerformClick()
+        Assert.True(WaitFor(Function() Status().Contains("disconnected") AndAlso form.mnuCommandStart.Enabled, 15000), Status())
+        CType(GetPrivate(form, "_mServer_obj"), CServer).StopServer()
+        Dim tries As Func(Of Integer) = Function() Split(Status(), "connecting (127.0.0.1:2)").Length
+        Dim tries_int As Integer = tries()
+        WaitFor(Function() False, 5000)                        ' the retry delay is 2 s
+        Assert.Equal(tries_int, tries())
     End Sub
 
     <Fact>
@@ -168,6 +180,23 @@ Public Class CaltaTixBroadcastTests
         StartFtp()
         Assert.True(WaitFor(Function() File.Exists(Live("index.xml")), 240000), Status())
         Assert.True(form.mnuCommandStop.Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub Quit_with_pages_left_ends_after_a_reconnect()
+        Dim upload As New CUpload With {.UploadSpeed = 16, .MaxReconnectRetries = 30}
+        Dim host As New CFtp.HostInfo With {.hostname_str = "127.0.0.1:2121", .usr_str = "user", .pwd_str = "pass"}
+        Assert.True(upload.Connect(host, True, 5000, "live"))
+        Dim data_byt(4095) As Byte                              ' 2 s each at 16 Kbps
+        For i As Integer = 1 To 3
+            Assert.True(upload.Queue(New CStreamPage(data_byt, data_byt.Length, data_byt.Length)))
+        Next
+        StopFtp()
+        Dim quit As Task(Of Boolean) = Task.Run(Function() upload.Quit(False))
+        Threading.Thread.Sleep(3000)
+        StartFtp()
+        Assert.True(quit.Wait(60000))
+        Assert.Equal("END", ReadIndex().FirstPage)
     End Sub
 
     <Fact>

@@ -55,6 +55,13 @@ Public Class CaltaTixWindowTests
         Assert.Equal(folder_str, form.txtMp3Folder.Text)
         Assert.True(form.chkRecurseMp3.Checked)
         Assert.EndsWith("show.set", form.Text)
+
+        ' a cancelled Open keeps the edits
+        form.txtFtpUser.Text = "bob"
+        CancelNextDialog()
+        form.mnuFileOpen.PerformClick()
+        Assert.Equal("bob", form.txtFtpUser.Text)
+
         Assert.False(CallPrivate(form, "load_custom_settings_file", Path.Combine(folder_str, "missing.set")))
 
         ' the settings in the window are saved on exit and come back at the next start
@@ -63,6 +70,20 @@ Public Class CaltaTixWindowTests
         form = OpenCaltaTix()
         Assert.Equal("carol", form.txtFtpUser.Text)
         form.Close()
+    End Sub
+
+    ''' <summary>Cancels the next modal dialog once the window's loop shows it.</summary>
+    Private Shared Sub CancelNextDialog()
+        Dim timer As New Timer With {.Interval = 300}
+        AddHandler timer.Tick, Sub()
+                                   For Each open_form As Form In Application.OpenForms.Cast(Of Form).ToArray
+                                       If open_form.Modal Then
+                                           timer.Stop()
+                                           open_form.DialogResult = DialogResult.Cancel
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
     End Sub
 
     <Fact>
@@ -98,6 +119,10 @@ Public Class CaltaTixWindowTests
         Assert.Equal("my show.set", args("use"))
         Assert.True(args.ContainsKey("start"))
         Assert.False(New CArgs("-noshadow").ContainsKey("use"))
+        ' a switch given twice, in either letter case: the last one counts
+        Dim twice As New CArgs("/use:a.set /start /USE:b.set")
+        Assert.Equal("b.set", twice("use"))
+        Assert.True(twice.ContainsKey("start"))
     End Sub
 
     <Fact>

@@ -74,6 +74,17 @@ Public Class DSoundLibTests
             Assert.Equal(read_int, CInt(New FileInfo(wav_str).Length - 44))
             Assert.True(read_int >= 11024)
             Assert.Equal(source_byt.Take(read_int).ToArray, data_byt)   ' a new buffer starts the source again
+
+            ' a chunk after the samples is not read as samples
+            Dim tail_str As String = Path.Combine(folder_str, "tail.wav")
+            WriteWave(tail_str, 8000, 1, Tone(8000, 1, 0.1))
+            Using tail As New FileStream(tail_str, FileMode.Append)
+                tail.Write(Text.Encoding.ASCII.GetBytes("LIST" & ChrW(4) & ChrW(0) & ChrW(0) & ChrW(0) & "INFO"), 0, 12)
+            End Using
+            Assert.True(player.OpenInputFile(tail_str))
+            Assert.Equal(1600, player.ReadInputFile(1000000, data_byt))
+            Assert.Equal(0, player.ReadInputFile(1000000, data_byt))
+            player.CloseInputFile()
         Finally
             Environment.SetEnvironmentVariable("DSOUND_CAPTURE_WAV", Nothing)
         End Try
@@ -103,6 +114,16 @@ Public Class DSoundLibTests
         Assert.True(WaitFor(Function() player.Status = CPlayback.Stream_Status.STOPPED, 4000))
         player.CloseInputFile()
 
+        ' a file longer than the buffer: the last second written still plays before the stop
+        WriteWave(Path.Combine(folder_str, "long.wav"), 8000, 1, Tone(8000, 1, 3))
+        Assert.True(player.OpenInputFile(Path.Combine(folder_str, "long.wav")))
+        Assert.True(player.OpenOutputDevice(8000, 16, 1, AddressOf player.ReadInputFile))
+        Assert.True(player.BeginPlayback())
+        Threading.Thread.Sleep(2600)
+        Assert.Equal(CPlayback.Stream_Status.PLAYING, player.Status)
+        Assert.True(WaitFor(Function() player.Status = CPlayback.Stream_Status.STOPPED, 3000))
+        player.CloseInputFile()
+
         ' PCM from a ReadMore delegate, ended while playing
         Dim asked_int As Integer = 0
         Assert.True(player.OpenOutputDevice(8000, 16, 2, Function(n As Integer, ByRef b() As Byte)
@@ -115,6 +136,11 @@ Public Class DSoundLibTests
         Assert.True(player.EndPlayback())
         Assert.Equal(CPlayback.Stream_Status.STOPPED, player.Status)
         Assert.False(player.EndPlayback())
+
+        ' a new start plays from the start of the buffer, where the new data is
+        Assert.True(player.BeginPlayback())
+        Assert.InRange(CInt(CallByName(GetPrivate(player, "mBuffer_obj"), "PlayPosition", CallType.Get)), 0, 4000)
+        Assert.True(player.EndPlayback())
     End Sub
 
     <Fact>
@@ -149,6 +175,14 @@ Public Class DSoundLibTests
         Assert.True(done.WaitOne(30000))
         Assert.True(result_bool)
         Assert.True(New FileInfo(target_str).Length > 150000)
+
+        ' a file that the decoder cannot read is a failure
+        File.WriteAllText(Path.Combine(folder_str, "bad.ogg"), "not a vorbis file")
+        done.Reset()
+        reader.DecodeAsync(Path.Combine(folder_str, "bad.ogg"), target_str)
+        Assert.True(done.WaitOne(30000))
+        Assert.False(result_bool)
+        Assert.Contains("exit code", reader.ErrorStr)
 
         ' a missing file is reported by the reader, a missing decoder by CCompressedReader
         Dim player2 As New CPlayback(New Form)

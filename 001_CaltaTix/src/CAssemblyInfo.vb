@@ -102,7 +102,7 @@ Public Class CArgs
                     arg_match = arg_regex.Match(token_str)
                     If arg_match.Success Then
                         key_str = arg_match.Groups("name").Value()
-                        Add(key_str, arg_match.Groups("value").Value().Trim(trim_ar))
+                        Item(key_str) = arg_match.Groups("value").Value().Trim(trim_ar)
                     ElseIf Not key_str Is Nothing Then
                         Item(key_str) = token_str.Trim(trim_ar)
                     End If

@@ -73,11 +73,15 @@ Class CEditor
                 End Try
             Loop While line_str IsNot Nothing And Substitute
 
-            ' Reached even after a failed line, and close errors are ignored.
+            ' Reached even after a failed line. The target's close writes what is still buffered, so
+            ' its failure is reported; the template is closed either way.
             Try
-                fs_src.Close()
                 fs_dst.Close()
             Catch ex As Exception
+                set_error("Substitute", "could not write target file " & ex.Message)
+                Substitute = False
+            Finally
+                fs_src.Close()
             End Try
         End If
 
@@ -127,8 +131,8 @@ Class CEditor
                 End If
 
                 res_str = Left(res_str, start_int - 1) & field_str & Mid(res_str, stop_int + 1)
-                ' The search restarts at the line start, so inserted values are scanned again.
-                start_int = InStr(res_str, "${")
+                ' The search goes on after the inserted value, so a value is never scanned again.
+                start_int = InStr(start_int + Len(field_str), res_str, "${")
             End While
             res_str = Mid(res_str, 2, Len(res_str) - 2)
         End If

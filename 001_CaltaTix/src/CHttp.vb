@@ -90,6 +90,8 @@ Friend Class CHttp
       ' Unused marks failures with no HTTP reply, such as a timeout or a name lookup error.
       If Not web_error_obj.Response Is Nothing Then out_http_error_int = CType(web_error_obj.Response, HttpWebResponse).StatusCode _
       Else out_http_error_int = HttpStatusCode.Unused
+      ' An error status comes with its response, which is closed below like any other.
+      req_resp_obj = web_error_obj.Response
     Catch error_obj
       out_error_str = error_obj.Message & " at " & url_str
     End Try
@@ -219,6 +221,8 @@ Friend Class CHttp
       out_error_str = web_error_obj.Message & " at " & url_str
       If Not web_error_obj.Response Is Nothing Then out_http_error_int = CType(web_error_obj.Response, HttpWebResponse).StatusCode _
       Else out_http_error_int = HttpStatusCode.Unused
+      ' An error status comes with its response, which is closed below like any other.
+      req_resp_obj = web_error_obj.Response
     Catch error_obj
       out_error_str = error_obj.Message & " at " & url_str
     End Try

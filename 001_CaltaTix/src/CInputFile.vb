@@ -46,7 +46,7 @@ Friend Class CInputFile
     ext_str = Path.GetExtension(path_str)
     If Len(ext_str) Then
       For ext_idx_int = 0 To UBound(SUPPORTED_FORMATS)
-        If "." & SUPPORTED_FORMATS(ext_idx_int) = ext_str Then
+        If "." & SUPPORTED_FORMATS(ext_idx_int) = LCase(ext_str) Then
           IsSupported = True
           Exit For
         End If
@@ -139,15 +139,17 @@ Friend Class CInputFile
       last_file_str = ""
       Do While Not exit_loop_bool
         ' The index wraps to 0 after the last file: with 3 files it runs 0, 1, 2, 0.
-        If src_file_idx_int >= Me.mSourceFiles_obj.Count - 1 Then
-          src_file_idx_int = 0
-        Else
-          src_file_idx_int += 1
-        End If
+        SyncLock (Me.mSrcFilesLocked_obj)
+          If src_file_idx_int >= Me.mSourceFiles_obj.Count - 1 Then
+            src_file_idx_int = 0
+          Else
+            src_file_idx_int += 1
+          End If
 
 
-        ' Collection is 1-based, hence the +1.
-        src_file_str = Me.mSourceFiles_obj(src_file_idx_int + 1)
+          ' Collection is 1-based, hence the +1.
+          src_file_str = Me.mSourceFiles_obj(src_file_idx_int + 1)
+        End SyncLock
         If src_file_str = last_file_str Then
           set_error("GetMoreData", "all audio files are unreadable", ALL_AUDIO_UNREADABLE)
           Me.mSrcStream_int = 0
@@ -172,7 +174,8 @@ Friend Class CInputFile
           total_frames_int = 0
         Else
           set_error("GetMoreData", CommonServer.Audio_obj.ErrorStr)
-          last_file_str = src_file_str
+          ' The first file that failed ends the loop when the index comes round to it again.
+          If last_file_str = "" Then last_file_str = src_file_str
         End If
       Loop
 

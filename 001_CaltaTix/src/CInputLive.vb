@@ -133,6 +133,9 @@ Class CInputLive
         mBlockCount_int = 0
         If Not ReturnValue Then
             set_error("begin_capture", CommonServer.Audio_obj.ErrorStr)
+            ' A stream that opened but did not start is closed, so the next attempt opens it anew.
+            If mSrcStream_int <> 0 Then CommonServer.Audio_obj.CloseStream(mSrcStream_int)
+            mSrcStream_int = 0
         End If
         begin_capture = ReturnValue
     End Function

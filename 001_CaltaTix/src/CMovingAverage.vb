@@ -16,7 +16,7 @@ Class CMovingAverage
             MovingAverageCount = mMovingAverageCount
         End Get
         Set(ByVal value_int As Integer)
-            ' Values below 2 are ignored. Lowering the limit does not drop values already stored.
+            ' Values below 2 are ignored. Lowering the limit drops the oldest values at the next Add.
             If value_int > 1 Then
                 SyncLock mStorage_obj
                     mMovingAverageCount = value_int
@@ -44,9 +44,9 @@ Class CMovingAverage
     Public Sub Add(ByVal value_dbl As Double)
         SyncLock mStorage_obj
             With mStorage_obj
-                If .Count = mMovingAverageCount Then
+                Do While .Count >= mMovingAverageCount
                     .Remove(1)
-                End If
+                Loop
                 Call .Add(value_dbl)
             End With
         End SyncLock

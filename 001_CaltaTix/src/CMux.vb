@@ -185,8 +185,8 @@ Friend Class CMux
                         Loop While datasize_int > 5
                     End If
                     ' One stream reaching its share is enough to close the page. A stream with no
-                    ' adapter reports 0 here, which also counts as full.
-                    page_segs_end_bool = page_segs_end_bool Or (datasize_int <= 5)
+                    ' adapter reports 0 here and has no share, so it does not count.
+                    If mAdapters_obj(i_int) IsNot Nothing Then page_segs_end_bool = page_segs_end_bool Or (datasize_int <= 5)
                 Next
                 ' Quitting is checked again so no page is queued once StopMux has run.
                 If page_segs_end_bool And Not mQuitting_bool Then

@@ -100,6 +100,7 @@ Public Class CPlay
             mStopping_bool = False
             mPlaying_bool = False
             mBuffering_bool = False
+            mPlaybackPaused_bool = False
 
             ' The stream is opened once and reused. StopPlayer only stops it, so a restart uses
             ' the same handle.

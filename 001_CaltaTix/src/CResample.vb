@@ -29,14 +29,13 @@ Friend Class CResample
         Dim isValid As Boolean = False
         out_trg_samples_int = 0
 
-        ' In this branch the source array reference is passed through, and the returned count is 0
-        ' even when the source holds samples.
+        ' In this branch the source array reference is passed through with its own count.
         If src_samples_int > 0 And trg_channels_int > 1 Then
             isValid = True
         Else
             ' no channel conversion needed
             out_trg_pcm_sng = src_pcm_sng
-            out_trg_samples_int = 0
+            out_trg_samples_int = src_samples_int
             ToStereo = True
         End If
 
@@ -128,6 +127,8 @@ Friend Class CResample
             ' Example: 498 frames times 44100/22050 gives 996. Going 44100 to 22050 with 1000
             ' samples and 2 channels gives 497 frames, then Int(497 * 0.5) = 248.
             resSamplesPerChannel = CType(Int(origSamplesPerChannel * (trg_rate_int / src_rate_int)), Integer)
+            ' A source too short to interpolate gives no frames rather than a negative size.
+            If resSamplesPerChannel < -1 Then resSamplesPerChannel = -1
             samples = resSamplesPerChannel * src_channels_int
 
             ' One extra frame is added because the loop below runs from 0 to resSamplesPerChannel
@@ -223,14 +224,13 @@ Friend Class CResample
         Dim isValid As Boolean = False
         out_trg_samples_int = 0
 
-        ' In this branch the source array reference is passed through, and the returned count is 0
-        ' even when the source holds samples.
+        ' In this branch the source array reference is passed through with its own count.
         If src_samples_int > 0 And trg_channels_int > 1 Then
             isValid = True
         Else
             ' no channel conversion needed
             out_trg_pcm_int = src_pcm_int
-            out_trg_samples_int = 0
+            out_trg_samples_int = src_samples_int
             ToStereo = True
         End If
 
@@ -317,6 +317,8 @@ Friend Class CResample
 
             origSamplesPerChannel = CType(Int(src_samples_int / src_channels_int - resampleRate), Integer) - 1
             resSamplesPerChannel = CType(Int(origSamplesPerChannel * (trg_rate_int / src_rate_int)), Integer)
+            ' A source too short to interpolate gives no frames rather than a negative size.
+            If resSamplesPerChannel < -1 Then resSamplesPerChannel = -1
             samples = resSamplesPerChannel * src_channels_int
 
             out_trg_samples_int = samples + src_channels_int
@@ -353,7 +355,7 @@ Friend Class CResample
 
                         Dim buf_sub As Double
                         Dim buf_sub_next As Double
-                        buf_sub = CType((buf_next - buf), Int16)
+                        buf_sub = CInt(buf_next) - buf
                         buf_sub_next = buf
 
                         ' Converting Double to Int16 rounds to the nearest value instead of
@@ -415,8 +417,8 @@ Friend Class CResample
 
         byteCount = array_byt.Length
         ' Each pair of bytes becomes one Int16 in native byte order. For example, 6 bytes give 3
-        ' values.
-        DeserializeShortArray = New Int16(CInt(byteCount / 2) - 1) {}
+        ' values, and an odd last byte is left out.
+        DeserializeShortArray = New Int16(byteCount \ 2 - 1) {}
 
         p = Marshal.AllocHGlobal(byteCount)
 

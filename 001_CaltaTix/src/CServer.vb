@@ -306,8 +306,9 @@ Public Class CServer
     End Function
 
     Sub StopServer()
-        ' Only sets a flag. The mux tick performs the stop, so this has no effect until the mux
-        ' timer is running.
+        ' Sets a flag and drops a pending reconnect. The mux tick performs the stop, so this has no
+        ' other effect until the mux timer is running.
+        Me.timReconnect_obj.Enabled = False
         mCancelTransfer_bool = True
     End Sub
 
@@ -724,6 +725,7 @@ Public Class CServer
                 res_bool = Me.mManager_obj.UpdateSetting(cpu_code_str, "<SECURITY_KEY>", idx_password, idx_set_url_str, url_idx_max_conn_str, idx_max_conn_str, dummy_str)
             Else
                 dummy_str = "Missing management server URL or password"
+                res_bool = False
             End If
             message_str = "Management server setting """ & url_idx_max_conn_str & """ "
             If res_bool Then

@@ -186,7 +186,7 @@ Class CSettings
 
         Try
 
-            Dim stream As New FileStream(mPath_str, FileMode.OpenOrCreate, FileAccess.Write, FileShare.None)
+            Dim stream As New FileStream(mPath_str, FileMode.Create, FileAccess.Write, FileShare.None)
 
             Try
 

@@ -59,6 +59,7 @@ Friend Class CStreamPage
     mEncryptionKey_str = ""
     mNextFile_str = ""
     mError_str = ""
+    ReDim mBuffer_byt(PAGE_HEADER_LENGTH - 1)
 
   End Sub
 
@@ -411,7 +412,7 @@ Friend Class CStreamPage
 
     'write the next file name
     length_int = 12
-    Array.Copy(System.Text.Encoding.ASCII.GetBytes(mNextFile_str), 0, _
+    Array.Copy(System.Text.Encoding.ASCII.GetBytes(mNextFile_str.PadRight(length_int)), 0, _
                result_byt, buffer_int, length_int)
 
     Array.Copy(result_byt, 0, Me.mBuffer_byt, 0, PAGE_HEADER_LENGTH)

@@ -14,6 +14,7 @@ Friend Class CStreamBuffer
     End Structure
     Private mBlocks_obj As New Queue
     Private mLength_int As Integer
+    Private mCleared_bool As Boolean
 
 
     Public Shared Trace_obj As New TraceSwitch("CStreamBuffer", "CStreamBuffer")    ' trace switch for this class
@@ -32,7 +33,12 @@ Friend Class CStreamBuffer
     '   public methods
     ' ---------------------------------------
     Public Sub Clear()
-        mBlocks_obj.Clear()
+        ' The block that Output was part way through goes too.
+        SyncLock mBlocks_obj
+            mBlocks_obj.Clear()
+            mLength_int = 0
+            mCleared_bool = True
+        End SyncLock
     End Sub
 
     Public Function Input(ByVal data_byt() As Byte, _
@@ -54,7 +60,7 @@ Friend Class CStreamBuffer
 
             SyncLock mBlocks_obj
                 mBlocks_obj.Enqueue(b)
-                Threading.Interlocked.Exchange(mLength_int, mLength_int + b.length_int)
+                Threading.Interlocked.Add(mLength_int, b.length_int)
             End SyncLock
 
             operation = True
@@ -81,6 +87,10 @@ Friend Class CStreamBuffer
 
         Dim no_others As Boolean = False
 
+        If mCleared_bool Then
+            mCleared_bool = False
+            first = True
+        End If
         Do
             If first Then
                 b.data_byt = Nothing
@@ -122,7 +132,7 @@ Friend Class CStreamBuffer
 
         ' Example: with blocks of 300 and 500 bytes, Output(400) returns 400 (300 + 100) and
         ' Length drops from 800 to 400. The next Output(400) returns the remaining 400.
-        Threading.Interlocked.Exchange(mLength_int, mLength_int - length_int)
+        Threading.Interlocked.Add(mLength_int, -length_int)
 
         Return length_int
 

@@ -141,7 +141,7 @@ Friend Class CStreamIndex
             End Try
         End Get
         Set(ByVal Value As Single)
-            mDoc_obj.SelectSingleNode("/index/speed").InnerText = CStr(Value)
+            mDoc_obj.SelectSingleNode("/index/speed").InnerText = Trim(Str(Value))
         End Set
     End Property
 

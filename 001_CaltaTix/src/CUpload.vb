@@ -331,6 +331,7 @@ Friend Class CUpload
   End If
 
   mConnected_bool = False
+  result_bool = True
 
   Return result_bool
  End Function
@@ -374,8 +375,8 @@ Friend Class CUpload
    If Not mAuxThreadRunning_bool Then
     Dim auxiliary_state_obj As New Thread(AddressOf send_pages)
     auxiliary_state_obj.Name = "CUpload.Auxiliary"
-    auxiliary_state_obj.Start()
     mAuxThreadRunning_bool = True
+    auxiliary_state_obj.Start()
    End If
   End If
 
@@ -629,7 +630,9 @@ Friend Class CUpload
 
   ' Peek rather than Dequeue: the page leaves the queue only after both the page and any due index
   ' upload succeed, so a failed send is retried with the same page after reconnect.
-  page_obj = mQueuedPages_obj.Peek
+  SyncLock mQueuedPages_obj
+   page_obj = mQueuedPages_obj.Peek
+  End SyncLock
 
   ' Page 1 starts a new upload, so the statistics and the pacing clock restart.
   If page_obj.Pagenum = 1 Then
@@ -819,7 +822,8 @@ Friend Class CUpload
   mConnecting_bool = True
 
   mFtp_obj.ftp_quit()
-  reset_connection_state()
+  ' A quit requested meanwhile stays set, so the send loop still ends once the queue is empty.
+  mConnected_bool = False
 
   ' Uses the same retry rule as Connect but with MaxReconnectRetries, and stops early when
   ' quitting with cancellation.

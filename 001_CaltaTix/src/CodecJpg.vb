@@ -154,9 +154,9 @@ Friend Class CodecJpg
             Dim proc_thread As New System.Threading.Thread( _
                 New System.Threading.ThreadStart(AddressOf process_packets))
             proc_thread.Name = "CodecJpg.Auxiliary"
-            proc_thread.Start()
             mAuxThreadRunning_bool = True
             mQuitting_bool = False
+            proc_thread.Start()
         End If
     End Sub
 
@@ -343,10 +343,12 @@ Friend Class CodecJpg
 
         clear_error()
 
-        'advance the source index and make sure it doesn't overflow
-        If source_int >= mSourceFiles_obj.Count Then source_int = 0
-        source_int += 1
-        file_path_str = mSourceFiles_obj.Item(source_int)
+        'advance the source index and make sure it doesn't overflow; SetSourceFolder may swap the list
+        SyncLock mSrcFilesLocked_obj
+            If source_int >= mSourceFiles_obj.Count Then source_int = 0
+            source_int += 1
+            file_path_str = mSourceFiles_obj.Item(source_int)
+        End SyncLock
 
         out_length_int = 0
         Try

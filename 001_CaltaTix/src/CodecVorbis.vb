@@ -327,8 +327,8 @@ Friend Class CodecVorbis
               'start auxiliary thread
               aux_thread_obj = New Threading.Thread(AddressOf process_packets)
               aux_thread_obj.Name = "CodecVorbis.Auxiliary"
-              aux_thread_obj.Start()
               Me.mAuxThreadRunning_bool = True
+              aux_thread_obj.Start()
             End If
           Else
             Me.set_error("StartCodec", "Encoder failed to start")
@@ -617,9 +617,10 @@ Friend Class CodecVorbis
           End If
         End If
 
-        'copy pcm data to playback
-        If Me.mPlayback_bool Then
-          Me.mPlayer_obj.Input(Me.mResampled_data_byt, Me.mResampled_bytes_int)
+        'copy pcm data to playback; the UI may switch the player meanwhile
+        Dim player_obj As CPlay = Me.mPlayer_obj
+        If Me.mPlayback_bool AndAlso player_obj IsNot Nothing Then
+          player_obj.Input(Me.mResampled_data_byt, Me.mResampled_bytes_int)
         End If
 
         If Me.mRecord_bool Then

@@ -42,9 +42,8 @@ Module Common
 
     Public Function Transmission_milliseconds(ByVal bytes_int As Integer, ByVal speed_sng As Single) As Integer
         Try
-            ' 1000 * bytes_int is an Integer product. Above about 2,147,483 bytes it overflows,
-            ' and the Catch then returns 0.
-            Return Int(1000 * bytes_int / (128 * speed_sng))
+            ' 1000.0 makes the product a Double, so large byte counts do not overflow.
+            Return Int(1000.0 * bytes_int / (128 * speed_sng))
         Catch
             Return 0
         End Try
@@ -148,13 +147,16 @@ Module Common
 
         br = New IO.BinaryReader(IO.File.Open(path_str, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read))
 
-        Do
-            block_byt = br.ReadBytes(1024)
-            bytesread_int = block_byt.Length
-            Array.Copy(block_byt, 0, byt, start_int, bytesread_int)
-            start_int += bytesread_int
-        Loop While bytesread_int <> 0
-        br.Close()
+        Try
+            Do
+                block_byt = br.ReadBytes(1024)
+                bytesread_int = block_byt.Length
+                Array.Copy(block_byt, 0, byt, start_int, bytesread_int)
+                start_int += bytesread_int
+            Loop While bytesread_int <> 0
+        Finally
+            br.Close()
+        End Try
 
         Return byt
     End Function
@@ -222,7 +224,8 @@ Module Common
                     Exit For
                 End Try
             Next
-            If recursive_bool Then
+            ' An unreadable folder is not searched for subfolders either.
+            If recursive_bool AndAlso GetFolderContents Then
                 folder_content_str = IO.Directory.GetDirectories(folder_path_str)
                 count_int = folder_content_str.Length
                 If count_int > 0 Then
@@ -230,8 +233,7 @@ Module Common
                     For i = 0 To count_int - 1
                         ' Each nested call first resets out_err_description_str, so a later
                         ' readable subfolder erases an earlier error text. The return value
-                        ' reflects this folder only. GetDirectories sits outside the Try, so its
-                        ' exceptions propagate.
+                        ' reflects this folder only.
                         GetFolderContents(folder_content_str(i), patterns_list_str, True, out_files_obj, out_err_description_str)
                     Next
                 End If

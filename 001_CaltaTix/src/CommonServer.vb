@@ -34,8 +34,10 @@ Module CommonServer
         ' Len is used as a Boolean, so any nonzero length counts as true.
         If Len(path_str) Then
             Try
-                ' Shrinks to the PictureBox size but never enlarges.
-                picbox_obj.Image = Resize(Image.FromFile(path_str), picbox_obj.Width, picbox_obj.Height, False)
+                ' Shrinks to the PictureBox size but never enlarges; the file's own image is released.
+                Using original_obj As Image = Image.FromFile(path_str)
+                    picbox_obj.Image = Resize(original_obj, picbox_obj.Width, picbox_obj.Height, False)
+                End Using
             Catch err_obj
                 ShowResizedImage = False
             End Try

@@ -172,10 +172,12 @@ Partial Public Class frmMain
             If Len(iFile_str) > 0 Then .FileName = iFile_str
             If .ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                 iFile_str = .FileName
+            Else
+                iFile_str = ""
             End If
         End With
         dlg.Dispose()
-        ' On cancel iFile_str still holds the current file name, so that file is loaded again.
+        ' On cancel the name is empty, so nothing is loaded and the edits in the window stay.
         load_custom_settings_file(iFile_str)
 
     End Sub
@@ -195,14 +197,15 @@ Partial Public Class frmMain
     Private Sub mnuFileSaveAs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFileSaveAs.Click
         'save custom settings file
 
-        show_save_file_dialog()
-        'save settings
-        save_settings(mCustomSettingsFile_str)
+        If show_save_file_dialog() Then
+            'save settings
+            save_settings(mCustomSettingsFile_str)
+        End If
 
     End Sub
 
-    Private Sub show_save_file_dialog()
-        'prompts file to save custom settings
+    Private Function show_save_file_dialog() As Boolean
+        'prompts file to save custom settings; returns False on cancel
 
         Dim dlg As SaveFileDialog = New SaveFileDialog()
         Dim iFolder_str As String = mCustomSettingsFolder_str
@@ -219,6 +222,7 @@ Partial Public Class frmMain
             If Len(iFile_str) > 0 Then .FileName = iFile_str
             If .ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                 iFile_str = .FileName
+                show_save_file_dialog = True
             End If
         End With
         dlg.Dispose()
@@ -227,7 +231,7 @@ Partial Public Class frmMain
         mCustomSettingsFile_str = iFile_str
         Me.Text = "BS-Server Free Edition " & System.IO.Path.GetFileName(mCustomSettingsFile_str)
 
-    End Sub
+    End Function
 
     Private Sub mnuFileExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFileExit.Click
         Me.Close()

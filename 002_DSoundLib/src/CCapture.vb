@@ -285,8 +285,10 @@ Public Class CCapture
 
         If Status = Stream_Status.CAPTURING Then
 
-            'set to stopping
-            Status = Stream_Status.STOPPING
+            'set to stopping, unless the worker has set STOPPED since the check
+            SyncLock Me
+                If Status <> Stream_Status.STOPPED Then Status = Stream_Status.STOPPING
+            End SyncLock
 
             'stop capture buffer
             mBuffer_obj.Stop()
@@ -584,7 +586,9 @@ Public Class CCapture
         mBuffer_obj.Stop()
 
         'change to stopped status
-        Status = Stream_Status.STOPPED
+        SyncLock Me
+            Status = Stream_Status.STOPPED
+        End SyncLock
 
     End Sub
 

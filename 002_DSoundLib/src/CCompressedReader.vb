@@ -35,9 +35,9 @@ Public Class CCompressedReader
 
     Public Shared ReadOnly Property Supported(ByVal path_str As String) As Boolean
         Get
-            ' The extension without its dot is searched for inside COMPRESSED_TYPES, ignoring
-            ' case, so ".MP3" gives "MP3", which is found.
-            Return InStr(COMPRESSED_TYPES, Mid(Path.GetExtension(path_str), 2), CompareMethod.Text) > 0
+            ' The extension without its dot is searched for as a whole entry of COMPRESSED_TYPES,
+            ' ignoring case, so ".MP3" gives "MP3", which is found, and no extension is not.
+            Return InStr(";" & COMPRESSED_TYPES & ";", ";" & Mid(Path.GetExtension(path_str), 2) & ";", CompareMethod.Text) > 0
         End Get
     End Property
 
@@ -162,7 +162,10 @@ Public Class CCompressedReader
                     'ignore
                 End Try
                 set_error("Decode", "lame.exe timeout", -1)
+            ElseIf process.ExitCode <> 0 Then
+                set_error("Decode", "lame.exe failed with exit code " & process.ExitCode, -1)
             End If
+            process.Close()
 
         Catch open_ex
             If mError_int = 0 Then

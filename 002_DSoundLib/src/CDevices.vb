@@ -170,8 +170,9 @@ Public Class CDevices
         Try
             Dim vol_int As Integer
             Dim line_obj As MixerLine
-            ' The lines come from the mixer currently set in Recording.DeviceId, which
-            ' GetCaptureDevices also changes.
+            ' The lines come from the mixer set in Recording.DeviceId, which GetCaptureDevices
+            ' also changes, so the selected line's mixer is set again first.
+            mMixers_obj.Recording.DeviceId = mCaptureDevice_obj.DeviceNumber
             Dim lines_col As MixerLines = mMixers_obj.Recording.UserLines
 
             'get relevant mixer line

@@ -236,6 +236,8 @@ Public Class CPlayback
                 iSamples_cnt = mReadMore_del(mBufferLength_int, bufferInitialData)
                 mBufferWritePos_int = 0
                 write_buffer(bufferInitialData)
+                ' A buffer stopped part way keeps its cursor; the new data starts at offset 0.
+                mBuffer_obj.SetCurrentPosition(0)
 
                 ' start the thread that passes data to the buffers
                 oThread = New Threading.Thread(AddressOf fill_buffer)
@@ -269,8 +271,11 @@ Public Class CPlayback
 
         If Status = Stream_Status.PAUSED Or Status = Stream_Status.PLAYING Then
             ' STOPPING must be set before the event is signalled so the woken thread skips
-            ' reading and leaves its loop.
-            Status = Stream_Status.STOPPING
+            ' reading and leaves its loop. Under the lock that fill_buffer takes to set STOPPED, it
+            ' does not hide a STOPPED that the thread has set since the check.
+            SyncLock Me
+                If Status <> Stream_Status.STOPPED Then Status = Stream_Status.STOPPING
+            End SyncLock
             mBuffer_obj.Stop()
             mAutoEvent_obj.Set()
             ' Blocks, polling every 100 ms, until fill_buffer sets STOPPED on its way out.
@@ -354,10 +359,23 @@ Public Class CPlayback
 
         Loop While ibytesRead_cnt <> 0 AndAlso Status <> Stream_Status.STOPPING
 
+        ' At the end of the data, the bytes already written play out: the wait ends once the
+        ' cursor passes the write position, or on EndPlayback.
+        Dim pending_int As Integer = (mBufferWritePos_int - mBuffer_obj.PlayPosition + mBufferLength_int) Mod mBufferLength_int
+        Dim left_int As Integer
+        Do While Status <> Stream_Status.STOPPING
+            Threading.Thread.Sleep(20)
+            left_int = (mBufferWritePos_int - mBuffer_obj.PlayPosition + mBufferLength_int) Mod mBufferLength_int
+            If left_int > pending_int Then Exit Do
+            pending_int = left_int
+        Loop
+
         ' make sure we are stopped
         mBuffer_obj.Stop()
         ' Setting STOPPED here releases the wait in EndPlayback.
-        Status = Stream_Status.STOPPED
+        SyncLock Me
+            Status = Stream_Status.STOPPED
+        End SyncLock
     End Sub
 
     ''' <summary>

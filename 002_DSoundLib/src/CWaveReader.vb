@@ -160,9 +160,12 @@ Friend Class CWaveReader
         iRet_cnt = 0
         Try
             If Me._pos < Me._dataSize Then
-                out_byt = r_obj.ReadBytes(count_int)
+                ' No more than the data chunk holds, so a chunk after it is not read as samples.
+                out_byt = r_obj.ReadBytes(CInt(Math.Min(count_int, Me._dataSize - Me._pos)))
                 iRet_cnt = out_byt.Length
                 Me._pos += iRet_cnt
+                ' A file cut short of its declared size ends here.
+                If iRet_cnt = 0 Then Me._eof = True
             Else
                 Me._eof = True
             End If
@@ -225,6 +228,8 @@ Friend Class CWaveReader
             Me._eof = False
             Me._pos = 0
         Catch ex As Exception
+            ' The caller gets no reader to close, so the file and any decoded copy are released here.
+            Me.Close()
             Throw ex
         End Try
     End Sub

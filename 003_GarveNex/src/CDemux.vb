@@ -126,7 +126,8 @@ Friend Class CDemux
         If collection_obj Is Nothing OrElse collection_obj.Count = 0 Then
             Call set_error("StartDemux", "missing streams info")
         Else
-            For i = 0 To collection_obj.Count - 1
+            ' Streams beyond the two adapter slots are left out, as deserialize_page leaves them.
+            For i = 0 To Math.Min(collection_obj.Count, mAdapters_obj.Length) - 1
                 stream_info_struct = CType(collection_obj(i + 1), _
                     CStreamIndex.StreamInfo)
                 mAdapters_obj(i) = new_adapter(i, _
@@ -185,8 +186,9 @@ Friend Class CDemux
 
             Select Case id_event_int
                 Case CDownload.DownloadEvents.DISCONNECTED
-                    ' Ends page processing; later events are ignored until StartDemux runs again.
-                    mStopped_bool = True
+                    ' Ends page processing and stops the codecs; later events are ignored until
+                    ' StartDemux runs again.
+                    Call StopDemux()
 
                 Case CDownload.DownloadEvents.PAGE_RECEIVED
                     ' The state is decided from buffer levels left by earlier pages, before this
@@ -376,8 +378,8 @@ Friend Class CDemux
                             Seg_types)
                         seg_list_offset_int = seg_list_offset_int + shift_int
 
-                        ' A valid type is followed by a 4-byte length. With an invalid type only
-                        ' the type byte is consumed.
+                        ' A valid type is followed by a 4-byte length. With an invalid type the length
+                        ' is skipped too, so the next entry is read in place.
                         If Common.IsValidSegType(segment_struct.type_int) Then
 
                             shift_int = 4
@@ -405,6 +407,7 @@ Friend Class CDemux
                                 End If
                             End If
                         Else
+                            seg_list_offset_int = seg_list_offset_int + 4
                             seg_ok_bool = False
                         End If
 

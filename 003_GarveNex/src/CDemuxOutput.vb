@@ -191,12 +191,15 @@ Friend Class CDemuxOutput
     Public Sub Output()
         Dim ok_bool As Boolean
 
-        Do
-            ' Repeats until no terminated packet is left. An unfinished FIRST/MIDDLE run stays
-            ' queued for later pages.
-            ok_bool = Me.output_next_packet(Me.count_segments())
+        ' The queue is read under the lock that Input takes.
+        SyncLock mSegments_obj
+            Do
+                ' Repeats until no terminated packet is left. An unfinished FIRST/MIDDLE run stays
+                ' queued for later pages.
+                ok_bool = Me.output_next_packet(Me.count_segments())
 
-        Loop While ok_bool
+            Loop While ok_bool
+        End SyncLock
     End Sub
 
 

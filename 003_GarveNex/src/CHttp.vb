@@ -92,8 +92,9 @@ Friend Class CHttp
             If e.Response IsNot Nothing Then
                 ' A WebException that carries a response is an HTTP error status such as 404.
                 ' Without a response (timeout, name resolution, refused connection) there is no
-                ' status, and Unused marks that.
+                ' status, and Unused marks that. The response is closed below like any other.
                 out_http_error_int = CType(e.Response, HttpWebResponse).StatusCode
+                http_resp = CType(e.Response, HttpWebResponse)
             Else
                 out_http_error_int = HttpStatusCode.Unused
             End If
@@ -209,6 +210,7 @@ Friend Class CHttp
 
                 If e.Response IsNot Nothing Then
                     out_http_error_int = CType(e.Response, HttpWebResponse).StatusCode
+                    http_resp = CType(e.Response, HttpWebResponse)
                 Else
                     out_http_error_int = HttpStatusCode.Unused
                 End If

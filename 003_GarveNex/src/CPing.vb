@@ -307,7 +307,8 @@ Friend Class CPing
 
             response_fields_count_int = _
                 get_response_fields(temp_byt, response_length_int, response_str)
-            If response_fields_count_int > 0 Then
+            ' All four fields must be there: protocol, accepted, period and redirect.
+            If response_fields_count_int > RESPONSEFIELD_REDIRECT Then
                 ' Versions are compared as strings, character by character, so "1.0" passes and
                 ' "1.1" does not.
                 If response_str(RESPONSEFIELD_PROTOCOL) <= PING_VERSION Then

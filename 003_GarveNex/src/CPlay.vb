@@ -113,6 +113,7 @@ Public Class CPlay
             mStopping_bool = False
             mPlaying_bool = False
             mBuffering_bool = False
+            mPlaybackPaused_bool = False
             ' The output stream is opened once and reused across stop and start; 0 means it is not
             ' open yet.
             If mPlaybackStream_int = 0 Then

@@ -105,11 +105,14 @@ Friend Class CProgress
                 old_area_rect = ClientRectangle
                 'new area width according to current value
                 percent_sng = CType((mValue_int - mMinimum_int) / (mMaximum_int - mMinimum_int), Single)
+                ' An empty range (Minimum = Maximum) gives 0/0; the bar is then empty.
+                If Single.IsNaN(percent_sng) Then percent_sng = 0
                 ori_area_rect.Width = _
                     CType(ori_area_rect.Width * percent_sng, Integer)
                 'old area width according to previous value
                 percent_sng = CType((ori_value_int - mMinimum_int) / _
                             (mMaximum_int - mMinimum_int), Single)
+                If Single.IsNaN(percent_sng) Then percent_sng = 0
                 old_area_rect.Width = _
                     CType(old_area_rect.Width * percent_sng, Integer)
 
@@ -135,6 +138,7 @@ Friend Class CProgress
     ''' The bar width scales with the control, so the whole control is repainted.
     ''' </summary>
     Protected Overrides Sub OnResize(ByVal e As System.EventArgs)
+        MyBase.OnResize(e)
         Invalidate()
     End Sub
 
@@ -146,6 +150,7 @@ Friend Class CProgress
         ' With a range of 0..100 and value 40, the bar covers 40% of the client width.
         Dim percent_sng As Single = CType((mValue_int - mMinimum_int) / (mMaximum_int - mMinimum_int), Single)
         Dim myRectangle As Rectangle = ClientRectangle
+        If Single.IsNaN(percent_sng) Then percent_sng = 0
 
         myRectangle.Width = _
             CType(myRectangle.Width * percent_sng, Integer)
@@ -155,8 +160,8 @@ Friend Class CProgress
             'paint borders
             Draw3DBorder(g)
         End If
+        ' The Graphics belongs to the paint event, so only the brush is released.
         mySolidBrush.Dispose()
-        g.Dispose()
 
     End Sub
 

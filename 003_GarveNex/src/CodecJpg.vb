@@ -184,6 +184,8 @@ Friend Class CodecJpg
         mQuitting_bool = False
         ' The codec starts paused, so Output does nothing until PlaybackPaused is set to False.
         mPlaybackPaused_bool = True
+        ' A restart after StopCodec needs a new timer.
+        If mTimer_obj Is Nothing Then mTimer_obj = New System.Threading.Timer(AddressOf wake_up, Nothing, -1, -1)
 
 
     End Sub
@@ -195,11 +197,15 @@ Friend Class CodecJpg
         ' StopCodec() 
         '----------------
         clear_error()
-        ' Disarms the timer before disposing it. StartCodec does not create a new timer, so Output
-        ' must not run again on this instance afterwards.
-        mTimer_obj.Change(-1, -1)
-        mTimer_obj.Dispose()
-        mTimer_obj = Nothing
+        ' Disarms the timer before disposing it, under the lock that a late timer callback takes.
+        ' A second call finds no timer; StartCodec makes a new one.
+        SyncLock mPackets_obj
+            If mTimer_obj IsNot Nothing Then
+                mTimer_obj.Change(-1, -1)
+                mTimer_obj.Dispose()
+            End If
+            mTimer_obj = Nothing
+        End SyncLock
         mPictureBox_obj = Nothing
         ' From here on Input discards packets.
         mQuitting_bool = True
@@ -242,7 +248,8 @@ Friend Class CodecJpg
         Dim delay_int As Integer
         Dim kf_float As Single
 
-        If Not mPlaybackPaused_bool Then
+        ' A stopped codec outputs nothing.
+        If Not mPlaybackPaused_bool And Not mQuitting_bool Then
 
             time_dto = Now
             ' hold back codec events
@@ -270,8 +277,9 @@ Friend Class CodecJpg
                 ' factor is 0.9, so 880 ms becomes 792 ms.
                 kf_float = CSng(1 - (mPackets_obj.Count - 40) * 0.01)
                 delay_int = CInt(delay_int * kf_float)
-                ' the timer in order to work needs a delay parameter greater than 0
-                If delay_int = 0 Then delay_int = 1
+                ' the timer in order to work needs a delay parameter greater than 0; above 140
+                ' queued packets the factor is negative
+                If delay_int <= 0 Then delay_int = 1
             End If
             ' re-enable data available events
             mTimer_obj.Change(delay_int, -1)
@@ -284,7 +292,11 @@ Friend Class CodecJpg
         '------------------------
         ' Timer trigger callback handler
         '----------------------
-        mTimer_obj.Change(-1, -1)
+        ' StopCodec may have released the timer while this callback was queued.
+        SyncLock mPackets_obj
+            If mTimer_obj Is Nothing Then Return
+            mTimer_obj.Change(-1, -1)
+        End SyncLock
         ' With packets waiting, the event is raised while mSleeping_bool stays True, so Input adds
         ' no extra events. With an empty queue the flag is cleared and the next Input raises the
         ' event.
@@ -350,7 +362,6 @@ Friend Class CodecJpg
             set_error("display_image", ex.Message)
             status_bool = False
         End Try
-        stream_obj.Close()
         If status_bool Then
             'bitmap is the image and we assign it to a picturebox
             pic_obj.Image = Common.Resize(bitm_obj, pic_obj.Width, pic_obj.Height, True)
@@ -359,6 +370,8 @@ Friend Class CodecJpg
             bitm_obj.Dispose()
             bitm_obj = Nothing
         End If
+        ' The decoded bitmap reads from the stream until it is resized, so the stream closes last.
+        stream_obj.Close()
 
         display_image = status_bool
     End Function

@@ -200,10 +200,10 @@ Friend Module Common
             Next index_int
             'the dump line is not complete,
             'a line break is needed
-            If total_int Mod BITS_PER_SAMPLE <> 0 Then
+            If end_index_int Mod BITS_PER_SAMPLE <> 0 Then
                 'fill the hex section of the line up with spaces
                 Dim sb As New StringBuilder()
-                sb.Insert(0, " ", 3 * (BITS_PER_SAMPLE - total_int Mod BITS_PER_SAMPLE))
+                sb.Insert(0, " ", 3 * (BITS_PER_SAMPLE - end_index_int Mod BITS_PER_SAMPLE))
                 line_hex.Append(sb.ToString())
                 'append the incomplete line
                 result_str.Append(line_hex.ToString() + line_ascii.ToString() + vbCrLf)
@@ -386,13 +386,13 @@ Friend Module Common
                 Catch ex As Exception
                     out_err_description_str = "unreadable folder " + folder_path_str
                     GetFolderContents = False
-                    ' Remaining patterns are skipped, but the recursion below still runs.
+                    ' Remaining patterns are skipped, and so is the recursion below.
                     Exit For
                 End Try
             Next
 
             ' A folder's own files, sorted, come before the files of its sorted subfolders.
-            If recursive_bool Then
+            If recursive_bool AndAlso GetFolderContents Then
                 'recurse into all folder's subfolders
                 folders_str = Directory.GetDirectories(folder_path_str)
                 folders_count_int = folders_str.Length

@@ -159,6 +159,14 @@ Public MustInherit Class CursorBuffer
         End SyncLock
     End Sub
 
+    ''' <summary>Moves the cursor to a byte offset in the buffer; no notification is passed.</summary>
+    Public Sub SetCurrentPosition(ByVal position_int As Integer)
+        SyncLock mLock_obj
+            mStart_lng += position_int - absolute_position() Mod mData_byt.Length
+            mLast_lng = absolute_position()
+        End SyncLock
+    End Sub
+
     Friend Sub SetNotifications(ByVal positions_arr() As BufferPositionNotify)
         SyncLock mLock_obj
             mNotify_arr = If(positions_arr, New BufferPositionNotify() {})
