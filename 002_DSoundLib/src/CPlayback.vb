@@ -361,13 +361,13 @@ Public Class CPlayback
 
         ' At the end of the data, the bytes already written play out: the wait ends once the
         ' cursor passes the write position, or on EndPlayback.
-        Dim pending_int As Integer = (mBufferWritePos_int - mBuffer_obj.PlayPosition + mBufferLength_int) Mod mBufferLength_int
+        Dim pending_int As Integer = mBufferLength_int
         Dim left_int As Integer
         Do While Status <> Stream_Status.STOPPING
-            Threading.Thread.Sleep(20)
             left_int = (mBufferWritePos_int - mBuffer_obj.PlayPosition + mBufferLength_int) Mod mBufferLength_int
             If left_int > pending_int Then Exit Do
             pending_int = left_int
+            Threading.Thread.Sleep(20)
         Loop
 
         ' make sure we are stopped
