@@ -281,8 +281,11 @@ Friend Class CodecJpg
                 ' queued packets the factor is negative
                 If delay_int <= 0 Then delay_int = 1
             End If
-            ' re-enable data available events
-            mTimer_obj.Change(delay_int, -1)
+            ' re-enable data available events, unless a StopCodec on the demux thread has
+            ' released the timer meanwhile
+            SyncLock mPackets_obj
+                If mTimer_obj IsNot Nothing Then mTimer_obj.Change(delay_int, -1)
+            End SyncLock
 
         End If
         Return packet_struct
