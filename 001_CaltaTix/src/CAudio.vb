@@ -262,7 +262,7 @@ Public Class CAudio
         mWriteMore_del = writeMore_del
         ' Capture is fixed at 16 bits and two channels. The caller's delegate is stored first so
         ' write_captured_data has a target.
-        If mCapture_obj.OpenInputDevice(sampling_rate_int, 16, 2, AddressOf write_captured_data) Then
+        If mCapture_obj.OpenInputDevice(sampling_rate_int, BITS_PER_SAMPLE, AUDIO_CHANNELS, AddressOf write_captured_data) Then
             stream_int = CAudio.INPUT_DEVICE
         Else
             set_error("OpenInputLiveStream", "device not available")
@@ -304,9 +304,9 @@ Public Class CAudio
             ' Converts at 2 bytes per sample both ways: 512 samples request 1024 bytes, and 1000
             ' bytes read return 500. CInt rounds halves to even, so 1003 bytes return 502. Zero or
             ' negative results pass through unchanged.
-            samples_int = mPlayback_obj.ReadInputFile(2 * requested_samples_int, out_samples_byt)
+            samples_int = mPlayback_obj.ReadInputFile(BYTES_PER_SAMPLE * requested_samples_int, out_samples_byt)
             If samples_int > 0 Then
-                samples_int = CInt(samples_int / 2)
+                samples_int = CInt(samples_int / BYTES_PER_SAMPLE)
             End If
         Else
             set_error("ReadInputStream", "invalid stream number")
@@ -331,7 +331,7 @@ Public Class CAudio
         mReadMore_del = readMore_del
         ' Playback is fixed at 16 bits with the caller's channel count. The delegate is stored
         ' first so read_playback_data has a target.
-        If mPlayback_obj.OpenOutputDevice(sampling_rate_int, 16, audio_channels_int, AddressOf read_playback_data) Then
+        If mPlayback_obj.OpenOutputDevice(sampling_rate_int, BITS_PER_SAMPLE, audio_channels_int, AddressOf read_playback_data) Then
             stream_int = OUTPUT_DEVICE
         Else
             set_error("OpenOutputStream", "device not available")
@@ -424,7 +424,7 @@ Public Class CAudio
         ok_bln = False
         clear_error()
         ' Files opened here are always 16-bit stereo at the caller's rate.
-        ok_bln = mCapture_obj.OpenOutputFile(path_str, sampling_rate_int, 16, 2)
+        ok_bln = mCapture_obj.OpenOutputFile(path_str, sampling_rate_int, BITS_PER_SAMPLE, AUDIO_CHANNELS)
         If Not ok_bln Then
             set_error("OpenOutputFile", "could not create wav file " + path_str)
         End If

@@ -77,7 +77,7 @@ Class CInputLive
             ' One second of 16-bit stereo is rate × 2 channels × 2 bytes, e.g. 176400 bytes at
             ' 44100 Hz. Until that much is buffered, nothing is taken and the sample count stays
             ' 0.
-            min_buffer_bytes_int = SamplingRate * 2 * 2
+            min_buffer_bytes_int = SamplingRate * AUDIO_CHANNELS * BYTES_PER_SAMPLE
             If mRecordingBuffer_obj.Length >= min_buffer_bytes_int Then
                 GetMoreData = GetData(1000, out_samples_int)
             Else
@@ -96,13 +96,13 @@ Class CInputLive
         If length_int > 0 Then
             ' Converts milliseconds to bytes: 1000 ms at 44100 Hz is 176400 bytes. The result is
             ' capped at what is buffered.
-            Dim length_bytes_int As Integer = CInt(SamplingRate * 2 * 2 * ms_int / 1000)
+            Dim length_bytes_int As Integer = CInt(SamplingRate * AUDIO_CHANNELS * BYTES_PER_SAMPLE * ms_int / 1000)
             If length_int < length_bytes_int Then
                 length_bytes_int = length_int
             End If
             ReDim GetData(length_bytes_int - 1)
             ' The count is half the bytes output, one per 16-bit value across both channels.
-            out_samples_int = CInt(mRecordingBuffer_obj.Output(length_bytes_int, GetData) / 2)
+            out_samples_int = CInt(mRecordingBuffer_obj.Output(length_bytes_int, GetData) / BYTES_PER_SAMPLE)
         End If
     End Function
 

@@ -15,7 +15,7 @@ Class CInputSynth
 
     Public Overrides ReadOnly Property ChannelInfo() As CAudio.Channel_Info
         Get
-            ChannelInfo.channels_int = 2
+            ChannelInfo.channels_int = AUDIO_CHANNELS
             ChannelInfo.sampling_rate_int = SamplingRate
         End Get
     End Property
@@ -46,7 +46,7 @@ Class CInputSynth
         Dim samples_total_int As Integer
 
         Dim sine_data_sht(SAMPLESPERMS_INT - 1) As Int16
-        Dim sine_data_byt(2 * SAMPLESPERMS_INT - 1) As Byte
+        Dim sine_data_byt(BYTES_PER_SAMPLE * SAMPLESPERMS_INT - 1) As Byte
         Dim pcm_data_byt() As Byte
         Dim x As Double
         ' Kept below the Int16 maximum of 32767 so CShort cannot overflow.
@@ -61,13 +61,13 @@ Class CInputSynth
 
         ' Counts 16-bit values across both channels. At 44100 Hz, CInt(1378.125) = 1378, giving
         ' 88192 values, or 176384 bytes.
-        out_samples_int = SAMPLESPERMS_INT * CInt(SamplingRate * 2 / 64)
-        ReDim pcm_data_byt(2 * out_samples_int - 1)
+        out_samples_int = SAMPLESPERMS_INT * CInt(SamplingRate * AUDIO_CHANNELS / SAMPLESPERMS_INT)
+        ReDim pcm_data_byt(BYTES_PER_SAMPLE * out_samples_int - 1)
 
         idx_int = 0
 
         ' Each step writes the same 16-bit value to left and right, four bytes per frame.
-        sample_startindex_int = 4
+        sample_startindex_int = AUDIO_CHANNELS * BYTES_PER_SAMPLE
         samples_total_int = UBound(pcm_data_byt) - sample_startindex_int + 1
 
         Dim pcm_pos_int As Integer

@@ -14,10 +14,10 @@ Friend Class CMux
     Private mTotalBandwidth_sng As Single
     Private mTransfer_obj As CUpload
     Private mQuitting_bool As Boolean
-    Private mAdapters_obj(1) As CMuxInput
-    Private mStreamMaxDataSize_int(1) As Integer
-    Private mStreamUsedDataSize_int(1) As Integer
-    Private mInputSegments_obj(1) As Collection
+    Private mAdapters_obj(MAX_STREAMS - 1) As CMuxInput
+    Private mStreamMaxDataSize_int(MAX_STREAMS - 1) As Integer
+    Private mStreamUsedDataSize_int(MAX_STREAMS - 1) As Integer
+    Private mInputSegments_obj(MAX_STREAMS - 1) As Collection
     Private mLoadingAdapters_bool As Boolean
 
     Public Shared Trace_obj As New TraceSwitch("CMux", "CMux")
@@ -25,7 +25,7 @@ Friend Class CMux
     Public Sub New(ByVal transfer_obj As CUpload)
         mTransfer_obj = transfer_obj
         Dim i_int As Integer
-        For i_int = 0 To 1
+        For i_int = 0 To MAX_STREAMS - 1
             mAdapters_obj(i_int) = Nothing
             mInputSegments_obj(i_int) = Nothing
         Next
@@ -61,7 +61,7 @@ Friend Class CMux
         clear_error()
         ' Only stream ids 0 and 1 exist, and each id can be taken once. A failed call returns
         ' Nothing with the reason in ErrorStr.
-        If stream_id_int >= 0 And stream_id_int < 2 Then
+        If stream_id_int >= 0 And stream_id_int < MAX_STREAMS Then
             If mAdapters_obj(stream_id_int) Is Nothing Then
                 If bandwidth_sng > 0 Then
                     adapter_obj = New CMuxInput(stream_id_int, _
@@ -89,13 +89,13 @@ Friend Class CMux
         ' with a buffered backlog.
         mLoadingAdapters_bool = True
         mTotalBandwidth_sng = 0
-        For i_int = 0 To 1
+        For i_int = 0 To MAX_STREAMS - 1
             If mAdapters_obj(i_int) IsNot Nothing Then
                 mTotalBandwidth_sng += mAdapters_obj(i_int).Bandwidth
             End If
         Next
         If mTotalBandwidth_sng > 0 Then
-            For i_int = 0 To 1
+            For i_int = 0 To MAX_STREAMS - 1
                 If mAdapters_obj(i_int) IsNot Nothing Then
                     ' Page space is split by bandwidth share and truncated. DataSize 10000 with
                     ' bandwidths 3 and 1 gives 7500 and 2500; uneven shares can leave a few bytes
@@ -112,7 +112,7 @@ Friend Class CMux
         End If
         If ok_bool Then
             Dim streams_coll As New Collection
-            For i_int = 0 To 1
+            For i_int = 0 To MAX_STREAMS - 1
                 If mAdapters_obj(i_int) IsNot Nothing Then
                     Dim stream_info_struct As New CStreamIndex.StreamInfo()
                     With stream_info_struct
@@ -152,7 +152,7 @@ Friend Class CMux
             Dim page_segs_end_bool As Boolean = False
             If mLoadingAdapters_bool Then
                 Dim adapters_ready_bool As Boolean = True
-                For i_int = 0 To 1
+                For i_int = 0 To MAX_STREAMS - 1
                     If mAdapters_obj(i_int) IsNot Nothing Then
                         adapters_ready_bool = adapters_ready_bool And _
                           mAdapters_obj(i_int).Ready
@@ -163,17 +163,17 @@ Friend Class CMux
                 End If
             End If
             If Not mLoadingAdapters_bool Then
-                For i_int = 0 To 1
+                For i_int = 0 To MAX_STREAMS - 1
                     Dim datasize_int As Integer
                     Dim adapter_end_bool As Boolean = False
                     datasize_int = remaining_datasize(i_int)
                     ' Five bytes is one segment list entry: a one-byte type plus a four-byte
                     ' length. The adapter is asked for datasize - 5 so the segment it returns
                     ' leaves room for its own entry. At 5 or less, no further segment fits.
-                    If datasize_int > 5 Then
+                    If datasize_int > sizeof_seg_descriptor Then
                         Do
                             Dim segment_struct As CMuxInput.Segment _
-                              = mAdapters_obj(i_int).Output(datasize_int - 5, _
+                              = mAdapters_obj(i_int).Output(datasize_int - sizeof_seg_descriptor, _
                                                             period_int, _
                                                             adapter_end_bool)
                             ' The end flag is set only when the adapter had no packet queued. The
@@ -182,18 +182,18 @@ Friend Class CMux
                             If adapter_end_bool Then Exit Do
                             acquire_segment(i_int, segment_struct)
                             datasize_int = remaining_datasize(i_int)
-                        Loop While datasize_int > 5
+                        Loop While datasize_int > sizeof_seg_descriptor
                     End If
                     ' One stream reaching its share is enough to close the page. A stream with no
                     ' adapter reports 0 here and has no share, so it does not count.
-                    If mAdapters_obj(i_int) IsNot Nothing Then page_segs_end_bool = page_segs_end_bool Or (datasize_int <= 5)
+                    If mAdapters_obj(i_int) IsNot Nothing Then page_segs_end_bool = page_segs_end_bool Or (datasize_int <= sizeof_seg_descriptor)
                 Next
                 ' Quitting is checked again so no page is queued once StopMux has run.
                 If page_segs_end_bool And Not mQuitting_bool Then
                     ' With more than 5 pages waiting for upload, the filled page stays open and
                     ' queuing is retried on the next call. The full stream takes no more segments
                     ' meanwhile.
-                    If mTransfer_obj.QueueCount <= 5 Then
+                    If mTransfer_obj.QueueCount <= CUpload.MAX_QUEUED_PAGES Then
                         Dim page_struct As CStreamPage = serialize_page()
                         ok_bool = mTransfer_obj.Queue(page_struct)
                         If Not ok_bool Then
@@ -225,7 +225,7 @@ Friend Class CMux
 
     Private Sub new_page()
         Dim i_int As Integer
-        For i_int = 0 To 1
+        For i_int = 0 To MAX_STREAMS - 1
             mStreamUsedDataSize_int(i_int) = 0
             If mAdapters_obj(i_int) IsNot Nothing Then
                 mInputSegments_obj(i_int) = New Collection
@@ -237,7 +237,7 @@ Friend Class CMux
         Get
             Dim count_int As Integer = 0
             Dim i_int As Integer
-            For i_int = 0 To 1
+            For i_int = 0 To MAX_STREAMS - 1
                 If mAdapters_obj(i_int) IsNot Nothing Then
                     count_int += 1
                 End If
@@ -249,7 +249,7 @@ Friend Class CMux
     Private ReadOnly Property sizeof_streams_list() As Integer
         Get
             '' stream count field + stream entries
-            Return 4 + streams_count * 4
+            Return sizeof_streams_count + streams_count * sizeof_stream_descriptor
         End Get
     End Property
 
@@ -258,7 +258,7 @@ Friend Class CMux
             Dim size_int As Integer = 0
             Dim stream_int As Integer
             '' segment lists
-            For stream_int = 0 To 1
+            For stream_int = 0 To MAX_STREAMS - 1
                 If mAdapters_obj(stream_int) IsNot Nothing Then
                     size_int += sizeof_seg_list(stream_int)
                 End If
@@ -270,7 +270,7 @@ Friend Class CMux
     Private ReadOnly Property sizeof_seg_list( _
             ByVal stream_id_int As Integer) As Integer
         Get
-          Return mInputSegments_obj(stream_id_int).Count * 5
+          Return mInputSegments_obj(stream_id_int).Count * sizeof_seg_descriptor
         End Get
     End Property
 
@@ -282,7 +282,7 @@ Friend Class CMux
         Get
           Dim size_int As Integer = 0
           Dim stream_int As Integer
-          For stream_int = 0 To 1
+          For stream_int = 0 To MAX_STREAMS - 1
               If mAdapters_obj(stream_int) IsNot Nothing Then
                   size_int += sizeof_stream_seg_data(stream_int, _
                                                      state_int)
@@ -366,7 +366,7 @@ Friend Class CMux
         Dim datasize_int As Integer
         Dim stream_int As Integer
 
-        datasize_int = 4
+        datasize_int = sizeof_streams_count
         ' BitConverter writes in machine byte order, so the header fields are little-endian on x86
         ' and x64 Windows.
         Array.Copy(BitConverter.GetBytes(streams_count), _
@@ -375,10 +375,10 @@ Friend Class CMux
                    offset_int, _
                    datasize_int)
         offset_int += datasize_int
-        For stream_int = 0 To 1
+        For stream_int = 0 To MAX_STREAMS - 1
             If mAdapters_obj(stream_int) IsNot Nothing Then
                 Dim listlength_int As Integer = mInputSegments_obj(stream_int).Count
-                datasize_int = 4
+                datasize_int = sizeof_segments_count
                 Array.Copy(BitConverter.GetBytes(listlength_int), _
                            0, _
                            out_data_byt, _
@@ -397,11 +397,11 @@ Friend Class CMux
         Dim segment_struct As CMuxInput.Segment
         Dim seglength_int As Integer
         Dim segtype_byt As Byte
-        For stream_int = 0 To 1
+        For stream_int = 0 To MAX_STREAMS - 1
             If mAdapters_obj(stream_int) IsNot Nothing Then
                 For Each segment_struct In mInputSegments_obj(stream_int)
                     segtype_byt = CByte(segment_struct.type_int)
-                    datasize_int = 1
+                    datasize_int = sizeof_seg_type
                     ' Only the first byte of the 16-bit value is copied. On a little-endian
                     ' machine that byte is the type value itself.
                     Array.Copy(BitConverter.GetBytes(CShort(segtype_byt)), _
@@ -411,7 +411,7 @@ Friend Class CMux
                                datasize_int)
                     offset_int += datasize_int
                     seglength_int = segment_struct.length_int
-                    datasize_int = 4
+                    datasize_int = sizeof_seg_data_length
                     Array.Copy(BitConverter.GetBytes(seglength_int), _
                                0, _
                                out_data_byt, _
@@ -428,7 +428,7 @@ Friend Class CMux
                                         ByVal offset_int As Integer) As Integer
         Dim stream_int As Integer = 0
         Dim segment_struct As CMuxInput.Segment
-        For stream_int = 0 To 1
+        For stream_int = 0 To MAX_STREAMS - 1
             If mAdapters_obj(stream_int) IsNot Nothing Then
                 For Each segment_struct In mInputSegments_obj(stream_int)
                     ' Null segments get a list entry but no data bytes, which matches the PACKED

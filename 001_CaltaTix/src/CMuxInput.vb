@@ -63,9 +63,9 @@ Friend Class CMuxInput
         Get
             Dim min_count_int As Integer
             Select Case mInfo_struct.media_type_str
-                Case "image/jpeg"
+                Case JPG_MEDIA_TYPE
                     min_count_int = 8
-                Case "audio/vorbis"
+                Case VORBIS_MEDIA_TYPE
                     min_count_int = 10
                 Case Else
                     min_count_int = 1

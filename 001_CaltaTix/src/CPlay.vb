@@ -105,7 +105,7 @@ Public Class CPlay
             ' The stream is opened once and reused. StopPlayer only stops it, so a restart uses
             ' the same handle.
             If mPlaybackStream_int = 0 Then
-                mPlaybackStream_int = Audio_obj.OpenOutputStream(mSamplingRate_int, 2, New CAudio.ReadMore(AddressOf read_playback_data))
+                mPlaybackStream_int = Audio_obj.OpenOutputStream(mSamplingRate_int, AUDIO_CHANNELS, New CAudio.ReadMore(AddressOf read_playback_data))
                 If mPlaybackStream_int = 0 Then set_error("StartPlayer.OpenOutputStream", Audio_obj.ErrorStr)
             End If
             If mPlaybackStream_int Then

@@ -640,7 +640,7 @@ Public Class CServer
             mCodecJpg_obj = New CodecJpg
             remux_speed_sng = Me.ImageSpeed_int
             With mCodecJpg_obj
-                .Adapter = Me.mMux_obj.NewAdapter(0, remux_speed_sng, "image/jpeg")
+                .Adapter = Me.mMux_obj.NewAdapter(0, remux_speed_sng, JPG_MEDIA_TYPE)
                 .Adapter.Quality = Me.ImageQuality_int
                 .Adapter.Width = Me.ImageWidth_int
                 .Adapter.Height = Me.ImageHeight_int
@@ -683,7 +683,7 @@ Public Class CServer
                     End If
                 End If
                 If res_bool Then
-                    .Adapter = Me.mMux_obj.NewAdapter(1, remux_speed_sng, "audio/vorbis")
+                    .Adapter = Me.mMux_obj.NewAdapter(1, remux_speed_sng, VORBIS_MEDIA_TYPE)
                     .Adapter.SamplingRate = CodecVorbis.ComputeSamplingRate(remux_speed_sng)
                     .Adapter.Bitrate = CodecVorbis.ComputeBitRate(remux_speed_sng)
                 End If
@@ -719,7 +719,7 @@ Public Class CServer
             idx_set_url_str = Nothing
             idx_password = Nothing
             dummy_str = Nothing
-            url_idx_max_conn_str = "mc"
+            url_idx_max_conn_str = CManage.SERVER_MANAGEMENT_REQUESTFIELD_MaxConnections
             idx_max_conn_str = Me.mManager_obj.MaxConnections
             If Me.mManager_obj.GetInfo(CManage.MANAGER_SCRIPTS.SCRIPT_SET, idx_password, idx_set_url_str) Then
                 res_bool = Me.mManager_obj.UpdateSetting(cpu_code_str, "<SECURITY_KEY>", idx_password, idx_set_url_str, url_idx_max_conn_str, idx_max_conn_str, dummy_str)

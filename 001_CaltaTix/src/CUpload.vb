@@ -157,10 +157,10 @@ Friend Class CUpload
    Return mEncryptionKey_str
   End Get
   Set(ByVal str As String)
-   ' The key is trimmed and cut to 100 characters. An empty key marks the index as unencrypted.
+   ' The key is trimmed and cut to its maximum length. An empty key marks the index as unencrypted.
    str = str.Trim
-   If Len(str) > 100 Then
-    str = Left(str, 100)
+   If Len(str) > CStreamPage.MAX_KEY_LENGTH Then
+    str = Left(str, CStreamPage.MAX_KEY_LENGTH)
    End If
    mEncryptionKey_str = str
   End Set
@@ -278,7 +278,7 @@ Friend Class CUpload
     result_bool = send_index(-1) > 0
 
     If result_bool Then
-     mFtp_obj.ftp_del("index.xml") ' do not check for errors with ftp_del() because the file could not exist
+     mFtp_obj.ftp_del(CStreamIndex.INDEX_FILE_NAME) ' do not check for errors with ftp_del() because the file could not exist
     End If
    End If
 
@@ -765,7 +765,7 @@ Friend Class CUpload
 
   ' -1 publishes the END marker; Connect and the end of send_pages use it.
   If pagenum_int = -1 Then
-   index_obj.FirstPage = "END"
+   index_obj.FirstPage = CStreamIndex.LAST_PAGE_TOKEN
    index_obj.FirstPageNumber = 0
    upload_index_bool = True
   ElseIf pagenum_int = 1 Then ' at the beginning of a new upload
@@ -785,7 +785,7 @@ Friend Class CUpload
   End If
 
   If upload_index_bool Then
-   data_size_int = mFtp_obj.ftp_put(Encoding.UTF8.GetBytes(index_obj.Xml), "index.xml")
+   data_size_int = mFtp_obj.ftp_put(Encoding.UTF8.GetBytes(index_obj.Xml), CStreamIndex.INDEX_FILE_NAME)
    If data_size_int > 0 Then
     ' READY is raised once per upload, on the first index written at or past page N.
     If Not ready_bool AndAlso pagenum_int >= mServerFilesCount_int Then
@@ -809,7 +809,7 @@ Friend Class CUpload
   If number_int = 0 Then
    number_int = mServerFilesCount_int
   End If
-  Dim file_str As String = Format(number_int, "00000000") & ".DAT"
+  Dim file_str As String = Format(number_int, "00000000") & "." & CStreamPage.PAGE_EXTENSION
   Return file_str
  End Function
  Private Function reconnect() As Boolean

@@ -430,7 +430,7 @@ Friend Class CodecJpg
             Dim encoders_obj() As ImageCodecInfo = ImageCodecInfo.GetImageEncoders()
             Dim iter_int As Integer
             For iter_int = 0 To encoders_obj.Length - 1
-                If encoders_obj(iter_int).MimeType = "image/jpeg" Then
+                If encoders_obj(iter_int).MimeType = JPG_MEDIA_TYPE Then
                     jpeg_info_obj = encoders_obj(iter_int)
                     Exit For
                 End If

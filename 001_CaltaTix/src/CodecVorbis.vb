@@ -317,9 +317,9 @@ Friend Class CodecVorbis
         Me.mInputSynth_obj.SamplingRate = Me.mAdapter_obj.SamplingRate
 
         'start workers (stereo)
-        If Me.mVorbisDecoder_obj.StartDecoder(2, Me.mAdapter_obj.SamplingRate, _
+        If Me.mVorbisDecoder_obj.StartDecoder(AUDIO_CHANNELS, Me.mAdapter_obj.SamplingRate, _
             Me.mAdapter_obj.Bitrate) Then
-          If Me.mVorbisEncoder_obj.StartEncoder(2, Me.mAdapter_obj.SamplingRate, _
+          If Me.mVorbisEncoder_obj.StartEncoder(AUDIO_CHANNELS, Me.mAdapter_obj.SamplingRate, _
               Me.mAdapter_obj.Bitrate) Then
             ' The flag prevents a second auxiliary thread if StartCodec is called while one is
             ' still running.
@@ -605,7 +605,7 @@ Friend Class CodecVorbis
             ' 2000 ms at 44100 Hz is 352800 bytes. ReDim yields a zero-filled buffer, and a
             ' period of 0 yields an empty one.
             Me.mResampled_bytes_int = CInt(Int(sec_silence_sng / 1000 * _
-              Me.mAdapter_obj.SamplingRate * 2 * 2))
+              Me.mAdapter_obj.SamplingRate * AUDIO_CHANNELS * BYTES_PER_SAMPLE))
             ReDim Me.mResampled_data_byt(Me.mResampled_bytes_int - 1)
           Else
             'sleep for thread adaptation for inactive live
@@ -670,7 +670,7 @@ Friend Class CodecVorbis
     ' The buffer is 8 header bytes plus the UTF-8 XML, so empty XML gives an 8-byte packet.
     Dim data_byt(8 + UBound(xml_data_byt)) As Byte
     ' The fixed 8-byte prefix is written in the byte order BitConverter uses.
-    Array.Copy(BitConverter.GetBytes(334262205086188804L), data_byt, 8)
+    Array.Copy(BitConverter.GetBytes(CMetaInfo.VORBIS_METAINFO_SIGNATURE), data_byt, 8)
     'copy the xml data after the header
     Array.Copy(xml_data_byt, 0, data_byt, 8, xml_data_byt.Length)
 
@@ -701,31 +701,31 @@ Friend Class CodecVorbis
         sampling_rate_int = channel_info_obj.sampling_rate_int
       Else
         Me.set_error("process_packets", "source sampling rate not found")
-        channels_int = 2
+        channels_int = AUDIO_CHANNELS
         sampling_rate_int = 44100
       End If
       channel_info_obj = Nothing 'free
     Else
       'CInputLive or CInputSynth
       sampling_rate_int = Me.mAdapter_obj.SamplingRate
-      channels_int = 2
+      channels_int = AUDIO_CHANNELS
     End If
 
     'reset at every start
     Me.mResampled_data_ready_bool = False
     ' The fast path shares the source buffer without copying. pcm_samples_int counts 16-bit
     ' samples across both channels, so the byte count is twice that.
-    If sampling_rate_int = Me.mAdapter_obj.SamplingRate And channels_int = 2 Then
+    If sampling_rate_int = Me.mAdapter_obj.SamplingRate And channels_int = AUDIO_CHANNELS Then
       Me.mResampled_data_byt = pcm_data_byt
-      Me.mResampled_bytes_int = pcm_samples_int * 2
+      Me.mResampled_bytes_int = pcm_samples_int * BYTES_PER_SAMPLE
     Else
       'resample samples,
       'make sure we work with a properly long buffer. it can gets shorter on the last read
       Dim resampled_data_byt() As Short 'as short array
       ' The last read can return fewer samples than the buffer holds. The buffer is cut to
       ' exactly pcm_samples_int samples before conversion.
-      If pcm_data_byt.Length <> pcm_samples_int * 2 Then
-        ReDim Preserve pcm_data_byt(pcm_samples_int * 2 - 1)
+      If pcm_data_byt.Length <> pcm_samples_int * BYTES_PER_SAMPLE Then
+        ReDim Preserve pcm_data_byt(pcm_samples_int * BYTES_PER_SAMPLE - 1)
       End If
 
       Dim pcm_sample_ar() As Short = CResample.DeserializeShortArray(pcm_data_byt)
@@ -739,7 +739,7 @@ Friend Class CodecVorbis
       If channels_int = 1 Then
         Dim stereo_data_ar() As Short
         Dim stereo_samples_int As Integer
-        CResample.ToStereo(resampled_data_byt, resampled_samples_int, 2, stereo_data_ar, stereo_samples_int)
+        CResample.ToStereo(resampled_data_byt, resampled_samples_int, AUDIO_CHANNELS, stereo_data_ar, stereo_samples_int)
         resampled_data_byt = stereo_data_ar
         resampled_samples_int = stereo_samples_int
       End If

@@ -18,15 +18,14 @@ Partial Public Class frmMain
         KeyPreview = True
 
         ' The refresh timer starts disabled, while the clocks tick from load onward.
-        timRefreshUI.Interval = 50
+        timRefreshUI.Interval = CodecVorbis.LEVEL_SAMPLING_INTERVAL
         timRefreshUI.Enabled = False
         timClocks.Enabled = True
 
         mManager_obj = New CManage()
         With mManager_obj
             .Enabled = False
-            ' The connection limit is set to 99999.
-            .MaxConnections = 99999
+            .MaxConnections = MANAGER_MAXCONN
         End With
         mServer_obj = New CServer()
         mServer_obj.ServerManager = mManager_obj
@@ -52,8 +51,7 @@ Partial Public Class frmMain
         End If
 
         cmdAudioRecord.Tag = False
-        ' The session key is limited to 100 characters.
-        txtSessionKey.MaxLength = 100
+        txtSessionKey.MaxLength = CStreamPage.MAX_KEY_LENGTH
 
         'load settings
         mCustomSettingsFolder_str = System.AppDomain.CurrentDomain.BaseDirectory
@@ -229,7 +227,7 @@ Partial Public Class frmMain
 
         ' save new file location
         mCustomSettingsFile_str = iFile_str
-        Me.Text = "BS-Server Free Edition " & System.IO.Path.GetFileName(mCustomSettingsFile_str)
+        Me.Text = FORM_TITLE & " " & System.IO.Path.GetFileName(mCustomSettingsFile_str)
 
     End Function
 

@@ -46,8 +46,8 @@ Partial Public Class frmMain
 
         'display correct version
         With frm
-            .CodeEdition = "RF"
-            .FormTitle = "BS-Server Free Edition"
+            .CodeEdition = CODE_EDITION
+            .FormTitle = FORM_TITLE
             .ShowDialog()
         End With
     End Sub
@@ -269,7 +269,7 @@ Partial Public Class frmMain
             Case CServer.ServerEvents.IMAGE_FILE
                 If chkDisplayJpg.Checked Then
                     'message format: path|caption
-                    Dim image_info_str() As String = Split(msg_str, "|")
+                    Dim image_info_str() As String = Split(msg_str, CodecJpg.INFO_FIELD_SEPARATOR)
                     If Not CommonServer.ShowResizedImage(picGenImage, image_info_str(0)) Then
                         print_status("invalid image file " + Path.GetFileName(image_info_str(0)))
                     End If
@@ -352,7 +352,7 @@ Partial Public Class frmMain
 
     Private Sub set_UI_Idle()
         'application idle: not connected, not broadcasting
-        Me.Text = "BS-Server Free Edition"
+        Me.Text = FORM_TITLE
         Me.Cursor = Cursors.Arrow
         Me.mnuCommandStart.Enabled = True
         Me.mnuCommandStop.Enabled = False
@@ -376,7 +376,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub set_UI_Connecting()
-        Me.Text = "BS-Server Free Edition " + mManager_obj.IdxTitle
+        Me.Text = FORM_TITLE + " " + mManager_obj.IdxTitle
         Me.Cursor = Cursors.WaitCursor
         Me.mnuCommandStart.Enabled = False
         Me.mnuCommandStop.Enabled = True
@@ -643,7 +643,7 @@ Partial Public Class frmMain
             mCustomSettingsFile_str = path_str
 
             'display loaded file in caption
-            Me.Text = "BS-Server Free Edition " + Path.GetFileName(path_str)
+            Me.Text = FORM_TITLE + " " + Path.GetFileName(path_str)
 
             'load settings from file
             load_ok_bool = load_settings(0, path_str)
@@ -780,7 +780,7 @@ Partial Public Class frmMain
 
 
                 ' Image speed is kept at 1 or more.
-                If .JpgSpeed < 1 Then .JpgSpeed = 1
+                If .JpgSpeed < MIN_JPG_BANDWIDTH Then .JpgSpeed = MIN_JPG_BANDWIDTH
                 Me.txtJpgSpeed.Text = Trim(Str(.JpgSpeed))
                 Me.txtJpgTiming.Text = Trim(Str(.JpgTiming))
                 Me.txtJpgQuality.Text = Trim(Str(.JpgQuality))
@@ -824,7 +824,7 @@ Partial Public Class frmMain
                     Me.lblJpgCaption.Text = ""
                 End If
 
-                If .JpgSpeed < 1 Then .JpgSpeed = 1
+                If .JpgSpeed < MIN_JPG_BANDWIDTH Then .JpgSpeed = MIN_JPG_BANDWIDTH
                 Me.txtJpgSpeed.Text = Trim(Str(.JpgSpeed))
                 Me.txtJpgTiming.Text = Trim(Str(.JpgTiming))
                 Me.txtJpgQuality.Text = Trim(Str(.JpgQuality))
@@ -834,11 +834,10 @@ Partial Public Class frmMain
 
                 'MP3 params
                 If .Audio Then
-                    ' When a preset has audio, the source at combo index 2 is selected; otherwise
-                    ' index 0.
-                    Me.cboAudioSource.SelectedIndex = 2
+                    ' A preset with audio takes it from files; otherwise audio is muted.
+                    Me.cboAudioSource.SelectedIndex = AudioSources.FILES
                 Else
-                    Me.cboAudioSource.SelectedIndex = 0
+                    Me.cboAudioSource.SelectedIndex = AudioSources.MUTE
                 End If
                 'check bandwidth to prevent overrun
                 If .Mp3Speed < MIN_AUDIO_BANDWIDTH Then .Mp3Speed = MIN_AUDIO_BANDWIDTH
@@ -873,7 +872,7 @@ Partial Public Class frmMain
         'management settings: initialise parameters + UI + server class until last online update downloaded
         mManager_obj.Enabled = False
         mManager_obj.SrvManUrl = ""
-        mManager_obj.MaxConnections = 99999
+        mManager_obj.MaxConnections = MANAGER_MAXCONN
 
         'suitable default: audio broadcast disabled > play button off
         Me.set_UI_playback_Mp3(False)

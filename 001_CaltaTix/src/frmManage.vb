@@ -126,7 +126,7 @@ Public Class frmManage
         Dim url As String = Nothing
 
         If mManager_obj.GetInfo(CManage.MANAGER_SCRIPTS.SCRIPT_DATA, url, "") Then
-            Diagnostics.Process.Start(url & "?" & "fi=1" & "&" & "si=" & My.Settings.InstallCode)
+            Diagnostics.Process.Start(url & "?" & CManage.SERVER_MANAGEMENT_REQUESTFIELD_Filter & "=1" & "&" & CManage.SERVER_MANAGEMENT_REQUESTFIELD_ServerInstallationCode & "=" & My.Settings.InstallCode)
         End If
 
     End Sub
