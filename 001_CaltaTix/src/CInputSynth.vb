@@ -25,7 +25,7 @@ Class CInputSynth
     End Sub
 
     Public Overrides Function GetMoreData(ByRef out_samples_int As Integer, ByRef out_meta_obj As CMetaInfo) As Byte()
-        Const SAMPLESPERMS_INT As Integer = 64
+        Const SAMPLES_PER_CYCLE As Integer = 64
         Dim SamplingRate_int As Integer = CInt(SamplingRate / 64)
 
         out_samples_int = 0
@@ -42,18 +42,18 @@ Class CInputSynth
         End If
 
         Dim idx_int As Integer
-        Dim sample_startindex_int As Integer
-        Dim samples_total_int As Integer
+        Dim frame_bytes_int As Integer
+        Dim last_frame_pos_int As Integer
 
-        Dim sine_data_sht(SAMPLESPERMS_INT - 1) As Int16
-        Dim sine_data_byt(BYTES_PER_SAMPLE * SAMPLESPERMS_INT - 1) As Byte
+        Dim sine_data_sht(SAMPLES_PER_CYCLE - 1) As Int16
+        Dim sine_data_byt(BYTES_PER_SAMPLE * SAMPLES_PER_CYCLE - 1) As Byte
         Dim pcm_data_byt() As Byte
         Dim x As Double
         ' Kept below the Int16 maximum of 32767 so CShort cannot overflow.
         Dim Amplitude_int As Integer = 29490
 
         ' One full sine cycle spans 64 samples. At 44100 Hz that is about 689 Hz.
-        x = 2 * System.Math.PI / SAMPLESPERMS_INT
+        x = 2 * System.Math.PI / SAMPLES_PER_CYCLE
         For idx_int = 0 To UBound(sine_data_sht)
             sine_data_sht(idx_int) = CShort(System.Math.Sin(idx_int * x) * Amplitude_int)
         Next
@@ -61,17 +61,17 @@ Class CInputSynth
 
         ' Counts 16-bit values across both channels. At 44100 Hz, CInt(1378.125) = 1378, giving
         ' 88192 values, or 176384 bytes.
-        out_samples_int = SAMPLESPERMS_INT * CInt(SamplingRate * AUDIO_CHANNELS / SAMPLESPERMS_INT)
+        out_samples_int = SAMPLES_PER_CYCLE * CInt(SamplingRate * AUDIO_CHANNELS / SAMPLES_PER_CYCLE)
         ReDim pcm_data_byt(BYTES_PER_SAMPLE * out_samples_int - 1)
 
         idx_int = 0
 
         ' Each step writes the same 16-bit value to left and right, four bytes per frame.
-        sample_startindex_int = AUDIO_CHANNELS * BYTES_PER_SAMPLE
-        samples_total_int = UBound(pcm_data_byt) - sample_startindex_int + 1
+        frame_bytes_int = AUDIO_CHANNELS * BYTES_PER_SAMPLE
+        last_frame_pos_int = UBound(pcm_data_byt) - frame_bytes_int + 1
 
         Dim pcm_pos_int As Integer
-        For pcm_pos_int = 0 To samples_total_int Step sample_startindex_int
+        For pcm_pos_int = 0 To last_frame_pos_int Step frame_bytes_int
             pcm_data_byt(pcm_pos_int) = sine_data_byt(idx_int)
             pcm_data_byt(pcm_pos_int + 1) = sine_data_byt(idx_int + 1)
             pcm_data_byt(pcm_pos_int + 2) = sine_data_byt(idx_int)

@@ -49,7 +49,7 @@ Public Class CServer
     ''' </summary>
     Private mExitRequest_bool As Boolean = False
     Private mCancelTransfer_bool As Boolean = False
-    Private mLastTansferEvent_int As CUpload.UploadEvents = CUpload.UploadEvents.READY
+    Private mLastTransferEvent_int As CUpload.UploadEvents = CUpload.UploadEvents.READY
     Private WithEvents timMux_obj As Timers.Timer
     Private WithEvents timReconnect_obj As Timers.Timer
     Private mMux_obj As CMux
@@ -378,7 +378,7 @@ Public Class CServer
                 ' Automatic reconnect only follows a stop caused by CONNECTION_LOST. A user stop
                 ' leaves some other event as the last one, and an exit request blocks reconnect
                 ' entirely.
-                If mLastTansferEvent_int = CUpload.UploadEvents.CONNECTION_LOST And FtpRetryEnabled_bool Then reconnect()
+                If mLastTransferEvent_int = CUpload.UploadEvents.CONNECTION_LOST And FtpRetryEnabled_bool Then reconnect()
             End If
         End If
     End Sub
@@ -404,7 +404,7 @@ Public Class CServer
                 raise_event(ServerEvents.CONNECTION_LOST, "connection lost (" & text_str & ")")
                 raise_event(ServerEvents.STOPPING, "")
                 ' Setting the cancel flag hands teardown to the next mux tick, which then
-                ' reconnects because mLastTansferEvent_int is set to CONNECTION_LOST below.
+                ' reconnects because mLastTransferEvent_int is set to CONNECTION_LOST below.
                 mCancelTransfer_bool = True
             Case CUpload.UploadEvents.DISCONNECTED
                 If Len(text_str) > 0 Then text_str = " (" & text_str & ")"
@@ -423,7 +423,7 @@ Public Class CServer
         End Select
         ' Recorded after every network message, so the mux tick can tell a lost connection from a
         ' normal stop.
-        mLastTansferEvent_int = CType(id_event_int, CUpload.UploadEvents)
+        mLastTransferEvent_int = CType(id_event_int, CUpload.UploadEvents)
     End Sub
 
     Private Sub mCodecJpg_obj_CodecEvent(ByVal id_event_int As CodecJpg.CodecEvents, ByVal text_str As String) Handles mCodecJpg_obj.CodecEvent
@@ -708,30 +708,30 @@ Public Class CServer
         ' A failed management-server update also fails the start, so the mux is never started.
         If res_bool AndAlso Me.mManager_obj.Enabled Then
             Dim cpu_code_str As String
-            Dim dummy_str As String
+            Dim error_str As String
             Dim message_str As String
             Dim idx_max_conn_str As String
-            Dim idx_set_url_str As String
             Dim idx_password As String
+            Dim idx_set_url_str As String
             Dim url_idx_max_conn_str As String
 
             cpu_code_str = My.Settings.InstallCode
-            idx_set_url_str = Nothing
             idx_password = Nothing
-            dummy_str = Nothing
+            idx_set_url_str = Nothing
+            error_str = Nothing
             url_idx_max_conn_str = CManage.SERVER_MANAGEMENT_REQUESTFIELD_MaxConnections
             idx_max_conn_str = Me.mManager_obj.MaxConnections
-            If Me.mManager_obj.GetInfo(CManage.MANAGER_SCRIPTS.SCRIPT_SET, idx_password, idx_set_url_str) Then
-                res_bool = Me.mManager_obj.UpdateSetting(cpu_code_str, "<SECURITY_KEY>", idx_password, idx_set_url_str, url_idx_max_conn_str, idx_max_conn_str, dummy_str)
+            If Me.mManager_obj.GetInfo(CManage.MANAGER_SCRIPTS.SCRIPT_SET, idx_set_url_str, idx_password) Then
+                res_bool = Me.mManager_obj.UpdateSetting(cpu_code_str, "<SECURITY_KEY>", idx_set_url_str, idx_password, url_idx_max_conn_str, idx_max_conn_str, error_str)
             Else
-                dummy_str = "Missing management server URL or password"
+                error_str = "Missing management server URL or password"
                 res_bool = False
             End If
             message_str = "Management server setting """ & url_idx_max_conn_str & """ "
             If res_bool Then
                 message_str &= "updated"
             Else
-                message_str &= "not updated: " & dummy_str
+                message_str &= "not updated: " & error_str
             End If
             Me.raise_event(ServerEvents.STATUS_MESSAGE, message_str)
         End If

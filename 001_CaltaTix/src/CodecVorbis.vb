@@ -424,8 +424,8 @@ Friend Class CodecVorbis
   End Function
 
   Public Shared Function ComputeSamplingRate(ByVal bandwidth_sng As Single) As Integer
-    Dim retval_int As Integer = mRefPoints_int(2, 1)
-    Dim bitrate_22k_i As Integer = mRefPoints_int(4, 1)
+    Dim bitrate_22k_i As Integer = mRefPoints_int(2, 1)
+    Dim bitrate_32k_i As Integer = mRefPoints_int(4, 1)
     Dim bitrate_44k_i As Integer = mRefPoints_int(6, 1)
 
     Dim bitrate_i As Integer = ComputeBitRate(bandwidth_sng)
@@ -435,9 +435,9 @@ Friend Class CodecVorbis
     If bitrate_i >= bitrate_44k_i Then
       'this bitrate is high enough to allow 44k sampling
       sampling_rate_i = 44100
-    ElseIf bitrate_i >= bitrate_22k_i Then
+    ElseIf bitrate_i >= bitrate_32k_i Then
       sampling_rate_i = 32000
-    ElseIf bitrate_i >= retval_int Then
+    ElseIf bitrate_i >= bitrate_22k_i Then
       sampling_rate_i = 22050
     Else
       sampling_rate_i = 11025
@@ -600,11 +600,11 @@ Friend Class CodecVorbis
 
           If Me.mAudioSource_int = AudioSources.FILE Then
             'insert a period of silence
-            Dim sec_silence_sng As Single = mPeriod_int
+            Dim silence_ms_sng As Single = mPeriod_int
             ' Silence length is mPeriod_int ms at the adapter rate, 2 channels, 2 bytes each;
             ' 2000 ms at 44100 Hz is 352800 bytes. ReDim yields a zero-filled buffer, and a
             ' period of 0 yields an empty one.
-            Me.mResampled_bytes_int = CInt(Int(sec_silence_sng / 1000 * _
+            Me.mResampled_bytes_int = CInt(Int(silence_ms_sng / 1000 * _
               Me.mAdapter_obj.SamplingRate * AUDIO_CHANNELS * BYTES_PER_SAMPLE))
             ReDim Me.mResampled_data_byt(Me.mResampled_bytes_int - 1)
           Else
@@ -721,7 +721,7 @@ Friend Class CodecVorbis
     Else
       'resample samples,
       'make sure we work with a properly long buffer. it can gets shorter on the last read
-      Dim resampled_data_byt() As Short 'as short array
+      Dim resampled_sample_ar() As Short
       ' The last read can return fewer samples than the buffer holds. The buffer is cut to
       ' exactly pcm_samples_int samples before conversion.
       If pcm_data_byt.Length <> pcm_samples_int * BYTES_PER_SAMPLE Then
@@ -730,20 +730,20 @@ Friend Class CodecVorbis
 
       Dim pcm_sample_ar() As Short = CResample.DeserializeShortArray(pcm_data_byt)
       pcm_samples_int = pcm_sample_ar.Length
-      resampled_data_byt = pcm_sample_ar
+      resampled_sample_ar = pcm_sample_ar
       Dim resampled_samples_int As Integer = pcm_samples_int
       If sampling_rate_int <> Me.mAdapter_obj.SamplingRate Then
         CResample.Resample(pcm_sample_ar, pcm_samples_int, channels_int, sampling_rate_int, _
-          Me.mAdapter_obj.SamplingRate, resampled_data_byt, resampled_samples_int)
+          Me.mAdapter_obj.SamplingRate, resampled_sample_ar, resampled_samples_int)
       End If
       If channels_int = 1 Then
         Dim stereo_data_ar() As Short
         Dim stereo_samples_int As Integer
-        CResample.ToStereo(resampled_data_byt, resampled_samples_int, AUDIO_CHANNELS, stereo_data_ar, stereo_samples_int)
-        resampled_data_byt = stereo_data_ar
+        CResample.ToStereo(resampled_sample_ar, resampled_samples_int, AUDIO_CHANNELS, stereo_data_ar, stereo_samples_int)
+        resampled_sample_ar = stereo_data_ar
         resampled_samples_int = stereo_samples_int
       End If
-      Me.mResampled_data_byt = CResample.SerializeShortArray(resampled_data_byt)
+      Me.mResampled_data_byt = CResample.SerializeShortArray(resampled_sample_ar)
       Me.mResampled_bytes_int = Me.mResampled_data_byt.Length
     End If
 

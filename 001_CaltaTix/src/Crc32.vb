@@ -71,7 +71,7 @@ Friend Class Crc32
   'Input : stream (read until its end)
   'Output: CRC checksum
   '-----------------------------------------------------------------------------
-  Function GetfCrc32(ByRef stream As Stream) As Integer
+  Function GetFileCrc32(ByRef stream As Stream) As Integer
     Dim crc32_int As Integer = &HFFFFFFFF
     Dim nPos As Integer
     Dim tabInd As Integer
@@ -92,7 +92,7 @@ Friend Class Crc32
 
     Return Not (crc32_int)
 
-  End Function 'GetfCrc32
+  End Function 'GetFileCrc32
 
 #End Region
 

@@ -98,13 +98,13 @@ Friend Class NumericTextBox : Inherits TextBox
         End If
 
         'Remove too many decimals
-        Dim number_of_decimals_int As Integer = InStr(value_str, ".")
-        If number_of_decimals_int > 0 Then
-            If (Len(value_str) - number_of_decimals_int) > mDecimals_int Then
+        Dim decimal_point_pos_int As Integer = InStr(value_str, ".")
+        If decimal_point_pos_int > 0 Then
+            If (Len(value_str) - decimal_point_pos_int) > mDecimals_int Then
                 If mDecimals_int > 0 Then
-                    value_str = value_str.Substring(0, number_of_decimals_int + mDecimals_int)
+                    value_str = value_str.Substring(0, decimal_point_pos_int + mDecimals_int)
                 Else
-                    value_str = value_str.Substring(0, number_of_decimals_int - 1)
+                    value_str = value_str.Substring(0, decimal_point_pos_int - 1)
                 End If
             End If
         End If

@@ -36,8 +36,8 @@ Partial Public Class frmMain
             Dim input_devices_al As ArrayList = Audio_obj.GetInputDevices
 
             If input_devices_al IsNot Nothing Then
-                For Each iput_dev_obj As CCaptureDevice In input_devices_al
-                    cboLiveAudio.Items.Add(iput_dev_obj)
+                For Each input_dev_obj As CCaptureDevice In input_devices_al
+                    cboLiveAudio.Items.Add(input_dev_obj)
                 Next
                 ' Selecting index 0 raises cboLiveAudio_SelectedIndexChanged, which calls
                 ' Audio_obj.SetInputDevice, so Audio_obj must already be assigned.
@@ -386,17 +386,17 @@ Partial Public Class frmMain
 
     End Sub
     Private Sub cboLiveAudio_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboLiveAudio.SelectedIndexChanged
-        Dim iput_dev_obj As CCaptureDevice = cboLiveAudio.SelectedItem
+        Dim input_dev_obj As CCaptureDevice = cboLiveAudio.SelectedItem
         Dim succeed_bool As Boolean
 
         Try
             ' Exceptions are swallowed. succeed_bool then stays False, so the failure is still
             ' reported below.
-            succeed_bool = Audio_obj.SetInputDevice(iput_dev_obj.DeviceNumber, iput_dev_obj.InputNumber)
+            succeed_bool = Audio_obj.SetInputDevice(input_dev_obj.DeviceNumber, input_dev_obj.InputNumber)
         Catch ex As Exception
         End Try
         If Not succeed_bool Then
-            print_status("SetInputDevice(" & iput_dev_obj.Description & ") failed")
+            print_status("SetInputDevice(" & input_dev_obj.Description & ") failed")
         End If
     End Sub
 

@@ -315,7 +315,7 @@ Partial Public Class frmMain
 
 #Region " ENCRYPTION "
 
-    Private Sub cmdGenKey_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdGenKey.Click
+    Private Sub cmdGenKey_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdGenKey.Click
         ' The key is a new GUID in its standard 36-character text form.
         txtSessionKey.Text = Guid.NewGuid.ToString()
         set_UI_encryption_status()
