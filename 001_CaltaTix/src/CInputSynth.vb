@@ -26,7 +26,6 @@ Class CInputSynth
 
     Public Overrides Function GetMoreData(ByRef out_samples_int As Integer, ByRef out_meta_obj As CMetaInfo) As Byte()
         Const SAMPLES_PER_CYCLE As Integer = 64
-        Dim SamplingRate_int As Integer = CInt(SamplingRate / 64)
 
         out_samples_int = 0
         out_meta_obj = Nothing

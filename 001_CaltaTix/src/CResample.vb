@@ -118,7 +118,6 @@ Friend Class CResample
             Dim origSamplesPerChannel As Integer
             Dim resSamplesPerChannel As Integer
             Dim samples As Integer
-            Dim f As Integer
 
             ' Frames per channel, minus one resample step, minus one more, so that reading the
             ' next frame while interpolating stays inside the source. Example: 1000 samples, 2
@@ -138,8 +137,6 @@ Friend Class CResample
             ReDim out_trg_pcm_sng(out_trg_samples_int - 1)
 
             For c = 1 To src_channels_int
-                f = CType(Int(out_trg_samples_int / src_channels_int), Integer)
-
                 ' each channel starts at its own interleaved offset
                 s = (c - 1)
                 Dim max As Integer
@@ -313,7 +310,6 @@ Friend Class CResample
             Dim origSamplesPerChannel As Integer
             Dim resSamplesPerChannel As Integer
             Dim samples As Integer
-            Dim f As Integer
 
             origSamplesPerChannel = CType(Int(src_samples_int / src_channels_int - resampleRate), Integer) - 1
             resSamplesPerChannel = CType(Int(origSamplesPerChannel * (trg_rate_int / src_rate_int)), Integer)
@@ -325,8 +321,6 @@ Friend Class CResample
             ReDim out_trg_pcm_int(out_trg_samples_int - 1)
 
             For c = 1 To src_channels_int
-                f = CType(Int(out_trg_samples_int / src_channels_int), Integer)
-
                 ' each channel starts at its own interleaved offset
                 s = (c - 1)
                 Dim max As Integer

@@ -636,11 +636,9 @@ Public Class CServer
         ' its own speed share.
         mMux_obj = New CMux(mTransfer_obj)
         If Me.SendImage_bool Then
-            Dim remux_speed_sng As Single
             mCodecJpg_obj = New CodecJpg
-            remux_speed_sng = Me.ImageSpeed_int
             With mCodecJpg_obj
-                .Adapter = Me.mMux_obj.NewAdapter(0, remux_speed_sng, JPG_MEDIA_TYPE)
+                .Adapter = Me.mMux_obj.NewAdapter(0, Me.ImageSpeed_int, JPG_MEDIA_TYPE)
                 .Adapter.Quality = Me.ImageQuality_int
                 .Adapter.Width = Me.ImageWidth_int
                 .Adapter.Height = Me.ImageHeight_int
@@ -661,9 +659,7 @@ Public Class CServer
         ' Audio is configured only if image setup succeeded. Otherwise the else branch disposes
         ' any codec left over.
         If res_bool And Me.SendAudio_bool Then
-            Dim remux_speed_sng As Single
             mCodecVorbis_obj = New CodecVorbis
-            remux_speed_sng = Me.AudioSpeed_int
             With mCodecVorbis_obj
                 Select Case Me.mAudioSource_int
                     Case AudioSources.MUTE
@@ -683,9 +679,9 @@ Public Class CServer
                     End If
                 End If
                 If res_bool Then
-                    .Adapter = Me.mMux_obj.NewAdapter(1, remux_speed_sng, VORBIS_MEDIA_TYPE)
-                    .Adapter.SamplingRate = CodecVorbis.ComputeSamplingRate(remux_speed_sng)
-                    .Adapter.Bitrate = CodecVorbis.ComputeBitRate(remux_speed_sng)
+                    .Adapter = Me.mMux_obj.NewAdapter(1, Me.AudioSpeed_int, VORBIS_MEDIA_TYPE)
+                    .Adapter.SamplingRate = CodecVorbis.ComputeSamplingRate(Me.AudioSpeed_int)
+                    .Adapter.Bitrate = CodecVorbis.ComputeBitRate(Me.AudioSpeed_int)
                 End If
                 If res_bool Then
                     .RecordFolder = Me.mRecordFolder_str

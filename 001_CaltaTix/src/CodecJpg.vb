@@ -366,7 +366,7 @@ Friend Class CodecJpg
             info_obj.Name = Path.GetFileName(file_path_str)
             info_obj.Title = Path.GetFileNameWithoutExtension(file_path_str)
             Dim info_xml_byt() As Byte = _
-                UTF8Encoding.UTF8.GetBytes((info_obj.Xml))
+                Encoding.UTF8.GetBytes(info_obj.Xml)
 
             'declare new file
             Dim event_text_str = file_path_str & INFO_FIELD_SEPARATOR
