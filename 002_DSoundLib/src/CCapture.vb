@@ -215,7 +215,7 @@ Public Class CCapture
             ' The event fires once for each filled piece.
             pos_notify_arr(index_int).Offset = mNotifySize_int * index_int + mNotifySize_int - 1
             ' Every position shares one event handle, so the worker cannot tell which piece fired.
-            ' It reads the capture position instead.
+            ' It reads the buffer positions instead.
             pos_notify_arr(index_int).EventNotifyHandle = mAutoEvent_obj.Handle
         Next
 
@@ -506,17 +506,17 @@ Public Class CCapture
 
     ''' <summary>
     ''' Worker loop. After each signal it hands on every whole piece between the last read offset
-    ''' and the capture position. It ends on STOPPING or when the delegate fails, then stops the
+    ''' and the read position. It ends on STOPPING or when the delegate fails, then stops the
     ''' buffer again and sets STOPPED, which releases EndCapture.
     ''' </summary>
     Private Sub writeout_buffer()
 
         '-declarations----------------------------------------------------------
 
-        Dim play_position_int As Integer
-        Dim data_start_int As Integer = 0
         Dim capture_position_int As Integer
-        Dim loops_bool As Boolean = False
+        Dim data_start_int As Integer = 0
+        Dim read_position_int As Integer
+        Dim write_failed_bool As Boolean = False
 
 
         '-code------------------------------------------------------------------
@@ -528,7 +528,7 @@ Public Class CCapture
 
             ' The position is read before the status check. When the status is STOPPING, nothing
             ' more is read from the buffer.
-            mBuffer_obj.GetCurrentPosition(play_position_int, capture_position_int)
+            mBuffer_obj.GetCurrentPosition(capture_position_int, read_position_int)
 
             'check to see if stop has been signalled
             If Status <> Stream_Status.STOPPING Then
@@ -538,29 +538,29 @@ Public Class CCapture
                 Dim byte_count_int As Integer
                 ' Read takes its length as an array of sizes, so the byte count is held in a
                 ' one-element array.
-                Dim discard_bytes_arr() As Integer = {capture_position_int - data_start_int}
+                Dim read_bytes_arr() As Integer = {read_position_int - data_start_int}
 
                 'check for negative amount to capture (loop figure)
-                If discard_bytes_arr(0) < 0 Then
-                    ' The capture position has wrapped past the end. For example, a start of
-                    ' 330720 and a capture position of 5000 give -325720 + 352768 = 27048.
-                    discard_bytes_arr(0) += mBufferLength_int
+                If read_bytes_arr(0) < 0 Then
+                    ' The read position has wrapped past the end. For example, a start of
+                    ' 330720 and a read position of 5000 give -325720 + 352768 = 27048.
+                    read_bytes_arr(0) += mBufferLength_int
                 End If
                 ' Only whole pieces are taken: 27048 becomes 22048. The remaining part of a piece
                 ' stays for the next signal.
-                discard_bytes_arr(0) -= discard_bytes_arr(0) Mod mNotifySize_int
+                read_bytes_arr(0) -= read_bytes_arr(0) Mod mNotifySize_int
 
                 'check to see if data available
-                If discard_bytes_arr(0) > 0 Then
+                If read_bytes_arr(0) > 0 Then
 
                     'redim array to allocate room for new data
-                    ReDim data_byt(discard_bytes_arr(0) - 1)
+                    ReDim data_byt(read_bytes_arr(0) - 1)
 
                     'get audio from buffer
                     data_byt = mBuffer_obj.Read(data_start_int, _
                                                 Type.GetType(CByte(0).GetType.ToString), _
                                                 0, _
-                                                discard_bytes_arr)
+                                                read_bytes_arr)
 
                     byte_count_int = data_byt.Length
 
@@ -571,7 +571,7 @@ Public Class CCapture
                         data_start_int = (data_start_int + byte_count_int) Mod mBufferLength_int
                     Else
                         'error writing to file - terminate
-                        loops_bool = True
+                        write_failed_bool = True
                     End If
 
                 End If
@@ -579,7 +579,7 @@ Public Class CCapture
             End If
 
             'continue until requested to stop or been told to stop
-        Loop Until loops_bool OrElse Status = Stream_Status.STOPPING
+        Loop Until write_failed_bool OrElse Status = Stream_Status.STOPPING
 
 
         'stop the sound buffer

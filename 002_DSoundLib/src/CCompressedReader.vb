@@ -17,7 +17,7 @@ Public Class CCompressedReader
     Private Const DECODING_TIMEOUT As Integer = 120000  '2min
     Private Const DECODER_NAME As String = "lame.exe"
 
-    Private Const Q2 As String = ControlChars.Quote
+    Private Const QUOTE As String = ControlChars.Quote
 
 
     '-class-variables----------------------------------------------------------------
@@ -130,7 +130,7 @@ Public Class CCompressedReader
             .FileName = Path.Combine(My.Application.Info.DirectoryPath, DECODER_NAME)
             ' Both paths are quoted so that paths with spaces reach the decoder as single
             ' arguments.
-            .Arguments = "--decode " & Q2 & src_path_str & Q2 & " " & Q2 & decoded_path_str & Q2
+            .Arguments = "--decode " & QUOTE & src_path_str & QUOTE & " " & QUOTE & decoded_path_str & QUOTE
             .UseShellExecute = False
             .CreateNoWindow = True
         End With

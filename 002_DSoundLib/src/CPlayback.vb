@@ -110,7 +110,7 @@ Public Class CPlayback
             mWaveReader_obj = New CWaveReader(path_str)
             mInfo_struct.channels_int = mWaveReader_obj.NumChannels
             mInfo_struct.sampling_rate_int = mWaveReader_obj.SampleRate
-            mInfo_struct.bits_per_sample_int = mWaveReader_obj.BitsPerSamples
+            mInfo_struct.bits_per_sample_int = mWaveReader_obj.BitsPerSample
             OpenInputFile = True
         Catch ex As Exception
             set_error(ORIGIN_str, ex.Message)

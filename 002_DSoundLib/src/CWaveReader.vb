@@ -10,7 +10,7 @@ Friend Class CWaveReader
     Private r_obj As IO.BinaryReader
 
     Private _riff As String
-    Private _lenght As UInt32
+    Private _length As UInt32
     Private _wave As String
     Private _format As String
     Private _size As UInt32
@@ -83,9 +83,9 @@ Friend Class CWaveReader
         End Get
     End Property
 
-    Public ReadOnly Property Lenght() As UInt32
+    Public ReadOnly Property Length() As UInt32
         Get
-            Return Me._lenght
+            Return Me._length
         End Get
     End Property
 
@@ -125,7 +125,7 @@ Friend Class CWaveReader
         End Get
     End Property
 
-    Public ReadOnly Property BitsPerSamples() As UInt16
+    Public ReadOnly Property BitsPerSample() As UInt16
         Get
             Return Me._bitsPerSample
         End Get
@@ -202,7 +202,7 @@ Friend Class CWaveReader
             Me._riff = New String(Me.r_obj.ReadChars(4))
             If Me._riff <> "RIFF" Then Throw New Exception("No Tag RIFF")
 
-            Me._lenght = Me.r_obj.ReadUInt32
+            Me._length = Me.r_obj.ReadUInt32
             Me._wave = New String(Me.r_obj.ReadChars(4))
             If Me._wave <> "WAVE" Then Throw New Exception("No Tag WAVE")
 
