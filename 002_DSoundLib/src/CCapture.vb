@@ -558,8 +558,8 @@ Public Class CCapture
 
                     'get audio from buffer
                     data_byt = mBuffer_obj.Read(data_start_int, _
-                                                Type.GetType(CByte(0).GetType.ToString), _
-                                                0, _
+                                                GetType(Byte), _
+                                                LockFlag.None, _
                                                 read_bytes_arr)
 
                     byte_count_int = data_byt.Length

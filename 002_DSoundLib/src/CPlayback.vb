@@ -123,11 +123,7 @@ Public Class CPlayback
     ''' exhausted.
     ''' </summary>
     Public Function ReadInputFile(ByVal bytes_int As Integer, ByRef out_samples_byt() As Byte) As Integer
-        Dim iRetBytes_int As Integer
-
-        iRetBytes_int = mWaveReader_obj.Read(bytes_int, out_samples_byt)
-
-        Return iRetBytes_int
+        Return mWaveReader_obj.Read(bytes_int, out_samples_byt)
     End Function
 
     Public Sub CloseInputFile()
@@ -225,7 +221,6 @@ Public Class CPlayback
     ''' </summary>
     Public Function BeginPlayback() As Boolean
         Dim oThread As Threading.Thread
-        Dim iSamples_cnt As Integer
         Dim bufferInitialData() As Byte
 
         BeginPlayback = False
@@ -233,7 +228,7 @@ Public Class CPlayback
         If Status <> Stream_Status.PLAYING Then
             If Status = Stream_Status.STOPPED Then
                 clear_buffer()
-                iSamples_cnt = mReadMore_del(mBufferLength_int, bufferInitialData)
+                mReadMore_del(mBufferLength_int, bufferInitialData)
                 mBufferWritePos_int = 0
                 write_buffer(bufferInitialData)
                 ' A buffer stopped part way keeps its cursor; the new data starts at offset 0.
