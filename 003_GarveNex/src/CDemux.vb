@@ -50,7 +50,7 @@ Friend Class CDemux
     ''' Exactly two slots, so there is no adapter for a stream id outside 0..1. Every loop here
     ''' skips a slot that is Nothing.
     ''' </summary>
-    Private mAdapters_obj(1) As CDemuxOutput
+    Private mAdapters_obj(MAX_STREAMS - 1) As CDemuxOutput
 
 
     Public Sub New(ByVal transfer_obj As CDownload)
@@ -58,7 +58,7 @@ Friend Class CDemux
 
         Me.mTransfer_obj = transfer_obj
 
-        For i = 0 To 1
+        For i = 0 To MAX_STREAMS - 1
             mAdapters_obj(i) = Nothing
         Next i
 
@@ -95,7 +95,7 @@ Friend Class CDemux
 
             ' Nothing when no adapter has this media type; the first matching adapter wins.
             codec_obj = Nothing
-            For i = 0 To 1
+            For i = 0 To MAX_STREAMS - 1
                 If mAdapters_obj(i) IsNot Nothing AndAlso _
                         mAdapters_obj(i).MediaType = media_type_str Then
                     codec_obj = mAdapters_obj(i).Codec
@@ -162,7 +162,7 @@ Friend Class CDemux
         If Not Me.mStopped_bool Then
             mStopped_bool = True
 
-            For i = 0 To 1
+            For i = 0 To MAX_STREAMS - 1
                 adapter_obj = mAdapters_obj(i)
                 If adapter_obj IsNot Nothing AndAlso _
                         adapter_obj.Codec IsNot Nothing Then
@@ -242,7 +242,7 @@ Friend Class CDemux
                     ' On any parse failure no adapter outputs for this page. Segments already
                     ' queued stay and are drained after the next clean page.
                     If deserialize_page(page_obj) Then
-                        For i = 0 To 1
+                        For i = 0 To MAX_STREAMS - 1
                             If mAdapters_obj(i) IsNot Nothing Then
                                 mAdapters_obj(i).Output()
                             End If
@@ -257,7 +257,7 @@ Friend Class CDemux
     Private Sub adapters_playback_paused(ByVal pause_bool As Boolean)
         Dim i As Integer
 
-        For i = 0 To 1
+        For i = 0 To MAX_STREAMS - 1
             If mAdapters_obj(i) IsNot Nothing Then
                 mAdapters_obj(i).PlaybackPaused = pause_bool
             End If
@@ -270,7 +270,7 @@ Friend Class CDemux
 
         empty_bool = False
 
-        For i = 0 To 1
+        For i = 0 To MAX_STREAMS - 1
             If mAdapters_obj(i) IsNot Nothing AndAlso _
                     mAdapters_obj(i).PlaybackBufferLevel = 0 Then
                 empty_bool = True
@@ -287,7 +287,7 @@ Friend Class CDemux
 
         full_bool = True
 
-        For i = 0 To 1
+        For i = 0 To MAX_STREAMS - 1
             If mAdapters_obj(i) IsNot Nothing AndAlso _
                     mAdapters_obj(i).PlaybackBufferLevel < 1 Then
                 full_bool = False
@@ -319,7 +319,7 @@ Friend Class CDemux
 
         Call clear_error()
 
-        If stream_id_int >= 0 And stream_id_int < 2 Then
+        If stream_id_int >= 0 And stream_id_int < MAX_STREAMS Then
             adapter_obj = New CDemuxOutput(stream_id_int, bandwidth_sng, _
                 media_type_str)
         Else
@@ -360,7 +360,7 @@ Friend Class CDemux
             ' segment order, right after all the segment lists.
             data_offset_int = seg_data_offset(page_byt)
 
-            For i = 0 To 1
+            For i = 0 To MAX_STREAMS - 1
                 ' Streams beyond the two slots, or beyond the count in the header, are not read.
                 If mAdapters_obj(i) IsNot Nothing AndAlso i < streams_count_int Then
 
@@ -373,7 +373,7 @@ Friend Class CDemux
                         segment_struct = New Segment()
                         segment_struct.stream_id_int = i
 
-                        shift_int = 1
+                        shift_int = sizeof_seg_type
                         segment_struct.type_int = CType(page_byt(seg_list_offset_int), _
                             Seg_types)
                         seg_list_offset_int = seg_list_offset_int + shift_int
@@ -382,7 +382,7 @@ Friend Class CDemux
                         ' is skipped too, so the next entry is read in place.
                         If Common.IsValidSegType(segment_struct.type_int) Then
 
-                            shift_int = 4
+                            shift_int = sizeof_seg_data_length
                             segment_struct.length_int = BitConverter.ToInt32(page_byt, _
                                 seg_list_offset_int)
                             seg_list_offset_int = seg_list_offset_int + shift_int
@@ -407,7 +407,7 @@ Friend Class CDemux
                                 End If
                             End If
                         Else
-                            seg_list_offset_int = seg_list_offset_int + 4
+                            seg_list_offset_int = seg_list_offset_int + sizeof_seg_data_length
                             seg_ok_bool = False
                         End If
 
@@ -484,20 +484,20 @@ Friend Class CDemux
         Dim offset_lng As Long
         Dim i As Integer
 
-        If page_byt Is Nothing OrElse page_byt.Length < 4 Then Return False
+        If page_byt Is Nothing OrElse page_byt.Length < sizeof_streams_count Then Return False
 
         streams_int = get_streams_count(page_byt)
         If streams_int < 0 Then Return False
 
         ' Long arithmetic keeps a large count read from the page from overflowing before it is
         ' compared with the length.
-        offset_lng = 4L + CLng(streams_int) * 4L
+        offset_lng = sizeof_streams_count + CLng(streams_int) * sizeof_stream_descriptor
         If offset_lng > page_byt.Length Then Return False
 
         For i = 0 To streams_int - 1
             count_int = segments_count(page_byt, i)
             If count_int < 0 Then Return False
-            offset_lng = offset_lng + CLng(count_int) * 5L
+            offset_lng = offset_lng + CLng(count_int) * sizeof_seg_descriptor
             If offset_lng > page_byt.Length Then Return False
         Next i
 
@@ -507,7 +507,7 @@ Friend Class CDemux
     Private Function get_sizeof_streams_list(ByVal page_byt() As Byte) _
             As Integer
         ' Example: 2 streams give 4 + 2 * 4 = 12 bytes.
-        Return 4 + get_streams_count(page_byt) * 4
+        Return sizeof_streams_count + get_streams_count(page_byt) * sizeof_stream_descriptor
     End Function
 
     Private Function segments_count(ByVal page_byt() As Byte, _
@@ -515,7 +515,7 @@ Friend Class CDemux
         Dim offset_int As Integer, counter_int As Integer
 
         ' The per-stream segment counts follow the stream count, 4 bytes each.
-        offset_int = 4 + stream_id_int * 4
+        offset_int = sizeof_streams_count + stream_id_int * sizeof_stream_descriptor
         counter_int = BitConverter.ToInt32(page_byt, offset_int)
 
         Return counter_int
@@ -533,7 +533,7 @@ Friend Class CDemux
         ' + 2 * 5 = 22.
         offset_int = get_sizeof_streams_list(page_byt)
         For i = 0 To stream_id_int - 1
-            offset_int = offset_int + Me.segments_count(page_byt, i) * 5
+            offset_int = offset_int + Me.segments_count(page_byt, i) * sizeof_seg_descriptor
         Next i
 
         Return offset_int
@@ -576,7 +576,7 @@ Friend Class CDemux
             For j = 1 To segments_count_int
                 segment_struct = New Segment()
 
-                shift_int = 1
+                shift_int = sizeof_seg_type
                 segment_struct.type_int = CType(page_byt(seg_list_offset_int), _
                     Seg_types)
                 seg_list_offset_int = seg_list_offset_int + shift_int
@@ -588,7 +588,7 @@ Friend Class CDemux
                         Seg_types.LASTDATASEG, Seg_types.SINGLEDATASEG, _
                         Seg_types.MIDDLESEG, Seg_types.NULLSEG
 
-                        shift_int = 4
+                        shift_int = sizeof_seg_data_length
                         segment_struct.length_int = BitConverter.ToInt32(page_byt, _
                             seg_list_offset_int)
                         seg_list_offset_int = seg_list_offset_int + shift_int

@@ -27,7 +27,7 @@ Friend Class CDemuxOutput
 
         ' Any media type other than "image/jpeg" gets the Vorbis codec.
         Select Case media_type_str
-            Case "image/jpeg"
+            Case JPG_MEDIA_TYPE
                 mCodec_obj = New CodecJpg()
 
             Case Else 'default
@@ -83,7 +83,7 @@ Friend Class CDemuxOutput
 
             ' Forwarded only for JPEG streams. CInt rounds to nearest with ties to even, so 74.5
             ' becomes 74.
-            If mInfo_struct.media_type_str = "image/jpeg" Then
+            If mInfo_struct.media_type_str = JPG_MEDIA_TYPE Then
                 codec_obj = CType(mCodec_obj, CodecJpg)
                 codec_obj.Quality = CInt(value)
             End If
@@ -99,7 +99,7 @@ Friend Class CDemuxOutput
 
             mInfo_struct.width_int = value
 
-            If mInfo_struct.media_type_str = "image/jpeg" Then
+            If mInfo_struct.media_type_str = JPG_MEDIA_TYPE Then
                 codec_obj = CType(mCodec_obj, CodecJpg)
                 codec_obj.Width = value
             End If
@@ -115,7 +115,7 @@ Friend Class CDemuxOutput
 
             mInfo_struct.height_int = value
 
-            If mInfo_struct.media_type_str = "image/jpeg" Then
+            If mInfo_struct.media_type_str = JPG_MEDIA_TYPE Then
                 codec_obj = CType(mCodec_obj, CodecJpg)
                 codec_obj.Height = value
             End If
@@ -133,7 +133,7 @@ Friend Class CDemuxOutput
 
             ' Only an "audio/vorbis" stream forwards the rate. Another non-JPEG type keeps it in
             ' the info alone, even though it also uses CodecVorbis.
-            If mInfo_struct.media_type_str = "audio/vorbis" Then
+            If mInfo_struct.media_type_str = VORBIS_MEDIA_TYPE Then
                 codec_obj = CType(mCodec_obj, CodecVorbis)
                 codec_obj.SamplingRate = value
             End If
@@ -149,7 +149,7 @@ Friend Class CDemuxOutput
 
             mInfo_struct.bitrate_int = value
 
-            If mInfo_struct.media_type_str = "audio/vorbis" Then
+            If mInfo_struct.media_type_str = VORBIS_MEDIA_TYPE Then
                 codec_obj = CType(mCodec_obj, CodecVorbis)
                 codec_obj.Bitrate = value
             End If

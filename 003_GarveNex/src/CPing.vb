@@ -259,7 +259,7 @@ Friend Class CPing
         timeout_int = CType(IIf(mPeriod_int = 0, FIRSTPING_TIMEOUT, mPeriod_int - 10), Integer) * 1000
 
         'post values
-        ReDim post_fields_str(9, 1)
+        ReDim post_fields_str(7 + MAX_STREAMS, 1)
         'ping version
         post_fields_str(0, 0) = REQUESTFIELD_ClientPingVersion
         post_fields_str(0, 1) = PING_VERSION
@@ -308,7 +308,7 @@ Friend Class CPing
             response_fields_count_int = _
                 get_response_fields(temp_byt, response_length_int, response_str)
             ' All four fields must be there: protocol, accepted, period and redirect.
-            If response_fields_count_int > RESPONSEFIELD_REDIRECT Then
+            If response_fields_count_int >= RESPONSEFIELDS Then
                 ' Versions are compared as strings, character by character, so "1.0" passes and
                 ' "1.1" does not.
                 If response_str(RESPONSEFIELD_PROTOCOL) <= PING_VERSION Then

@@ -92,7 +92,7 @@ Friend Class CodecVorbis
             ' Capacity for 15 seconds. Example: 44100 * 2 * 2 * 15 = 2,646,000 bytes, so 1,323,000
             ' buffered bytes give 0.5. With SamplingRate 0 the division yields Infinity or NaN
             ' rather than an exception.
-            Dim buffer_int As Integer = mSamplingRate_int * SIZEOF_SHORT * 2 * 15
+            Dim buffer_int As Integer = mSamplingRate_int * SIZEOF_SHORT * AUDIO_CHANNELS * 15
 
             Return CSng(mPlayer_obj.BufferedLength / buffer_int)
         End Get
@@ -201,7 +201,7 @@ Friend Class CodecVorbis
         clear_error()
         mQuitting_bool = False
         If Not mReleased_bool Then
-            If mVorbisDecoder_obj.StartDecoder(2, mSamplingRate_int, mBitRate_int) Then
+            If mVorbisDecoder_obj.StartDecoder(AUDIO_CHANNELS, mSamplingRate_int, mBitRate_int) Then
                 mPlayer_obj.SamplingRate = mSamplingRate_int
                 mPlayer_obj.StartPlayer()
                 ' The player starts paused, so nothing is heard until PlaybackPaused is set to
@@ -255,7 +255,7 @@ Friend Class CodecVorbis
                     ' PlaybackBufferLevel. Example: 882,000 bytes at 44100 give 5, so the title is
                     ' due 5 seconds from now. This needs a nonzero player SamplingRate, which
                     ' StartCodec sets.
-                    buf_int = CInt((mPlayer_obj.BufferedLength / 4) / mPlayer_obj.SamplingRate)
+                    buf_int = CInt((mPlayer_obj.BufferedLength / (SIZEOF_SHORT * AUDIO_CHANNELS)) / mPlayer_obj.SamplingRate)
                     item_str.play_dat = Now.AddSeconds(buf_int)
                     item_str.xml_str = System.Text.Encoding.UTF8.GetString(packet_struct.data_byt, 8, packet_struct.length_int - 8)
                     mMetaInfoQueue_obj.Enqueue(item_str)

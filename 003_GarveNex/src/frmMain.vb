@@ -90,9 +90,9 @@ Public Class frmMain
             If Len(key_str) = 0 Then
                 key_id = System.Guid.NewGuid
                 key_str = LCase(key_id.ToString)
-                SaveSetting(REG_KEY_APPNAME, REG_KEY_SECTION, REG_KEY_INSTALLCODE, CQcode.Encode(key_str, 1))
+                SaveSetting(REG_KEY_APPNAME, REG_KEY_SECTION, REG_KEY_INSTALLCODE, CQcode.Encode(key_str, CQcode.CipherCodes.NETWORK_2_WAY))
             Else
-                key_str = CQcode.Decode(key_str, 1)
+                key_str = CQcode.Decode(key_str, CQcode.CipherCodes.NETWORK_2_WAY)
             End If
             txtAboutInstallationCode.Text = key_str
         End If
@@ -622,7 +622,7 @@ Public Class frmMain
             Try
                 ' Streams are looked up by MIME type. A missing entry or a failed cast is shown as
                 ' "not found" instead of aborting.
-                With CType(mTransfer_obj.Streams("image/jpeg"), CStreamIndex.StreamInfo)
+                With CType(mTransfer_obj.Streams(JPG_MEDIA_TYPE), CStreamIndex.StreamInfo)
                     lblStatusImgStatus.Text = ""
                     ' Str puts a leading space before non-negative numbers, which Trim removes.
                     ' The untrimmed height gives "320 x 240".
@@ -639,7 +639,7 @@ Public Class frmMain
 
         If mCodecVorbis_obj IsNot Nothing Then
             Try
-                With CType(mTransfer_obj.Streams("audio/vorbis"), CStreamIndex.StreamInfo)
+                With CType(mTransfer_obj.Streams(VORBIS_MEDIA_TYPE), CStreamIndex.StreamInfo)
                     lblStatusAudioStatus.Text = ""
                     lblStatusAudioBandwidth.Text = Trim(Str(.bandwidth_sng))
                     lblStatusAudioSampling.Text = Trim(Str(.sampling_rate_int))
@@ -784,7 +784,7 @@ Public Class frmMain
                 'try to create one codec per stream
                 mDemux_obj = New CDemux(mTransfer_obj)
                 If mDemux_obj.StartDemux Then
-                    mCodecJpg_obj = mDemux_obj.Codec("image/jpeg")
+                    mCodecJpg_obj = mDemux_obj.Codec(JPG_MEDIA_TYPE)
                     If mCodecJpg_obj IsNot Nothing Then
                         With lblCaption
                             .BackColor = Color.AliceBlue
@@ -803,7 +803,7 @@ Public Class frmMain
                         ShowImageScalingControls(False)
                     End If
 
-                    mCodecVorbis_obj = mDemux_obj.Codec("audio/vorbis")
+                    mCodecVorbis_obj = mDemux_obj.Codec(VORBIS_MEDIA_TYPE)
                     If mCodecVorbis_obj IsNot Nothing Then
                         enable_audio_playback(is_audio_playback_enabled())
                         ' Audio starts paused while playback is muted.
