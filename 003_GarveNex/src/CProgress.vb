@@ -14,7 +14,7 @@ Friend Class CProgress
     Private mMinimum_int As Integer = 0
     Private mMaximum_int As Integer = 100
     Private mValue_int As Integer = mMinimum_int
-    Private mBarColor_int As System.Drawing.Color = Color.Blue
+    Private mBarColor_obj As System.Drawing.Color = Color.Blue
     Private mBorder_bool As Boolean = True
 
 
@@ -36,11 +36,11 @@ Friend Class CProgress
 
     Public Property ProgressBarColor() As System.Drawing.Color
         Get
-            Return mBarColor_int
+            Return mBarColor_obj
         End Get
         Set(ByVal Value As System.Drawing.Color)
-            If Not mBarColor_int.Equals(Value) Then
-                mBarColor_int = Value
+            If Not mBarColor_obj.Equals(Value) Then
+                mBarColor_obj = Value
                 Invalidate()
             End If
         End Set
@@ -86,7 +86,7 @@ Friend Class CProgress
         Set(ByVal Value As Integer)
             'stores the new bar current percentage
             '
-            Dim ori_area_rect, old_area_rect As Rectangle
+            Dim new_area_rect, old_area_rect As Rectangle
             Dim ori_value_int As Integer
             Dim percent_sng As Single
 
@@ -101,14 +101,14 @@ Friend Class CProgress
                     mValue_int = Value
                 End If
                 'calculate the old and new area
-                ori_area_rect = ClientRectangle
+                new_area_rect = ClientRectangle
                 old_area_rect = ClientRectangle
                 'new area width according to current value
                 percent_sng = CType((mValue_int - mMinimum_int) / (mMaximum_int - mMinimum_int), Single)
                 ' An empty range (Minimum = Maximum) gives 0/0; the bar is then empty.
                 If Single.IsNaN(percent_sng) Then percent_sng = 0
-                ori_area_rect.Width = _
-                    CType(ori_area_rect.Width * percent_sng, Integer)
+                new_area_rect.Width = _
+                    CType(new_area_rect.Width * percent_sng, Integer)
                 'old area width according to previous value
                 percent_sng = CType((ori_value_int - mMinimum_int) / _
                             (mMaximum_int - mMinimum_int), Single)
@@ -120,12 +120,12 @@ Friend Class CProgress
                 Dim dirty_rect As New Rectangle
                 ' Only the strip between the old and new bar ends is invalidated. With a width of
                 ' 200 and a range of 0..100, going from 25 to 50 invalidates x = 50, width 50.
-                If ori_area_rect.Width > old_area_rect.Width Then
+                If new_area_rect.Width > old_area_rect.Width Then
                     dirty_rect.X = old_area_rect.Size.Width
-                    dirty_rect.Width = ori_area_rect.Width - old_area_rect.Width
+                    dirty_rect.Width = new_area_rect.Width - old_area_rect.Width
                 Else
-                    dirty_rect.X = ori_area_rect.Size.Width
-                    dirty_rect.Width = old_area_rect.Width - ori_area_rect.Width
+                    dirty_rect.X = new_area_rect.Size.Width
+                    dirty_rect.Width = old_area_rect.Width - new_area_rect.Width
                 End If
                 dirty_rect.Height = Height
                 Invalidate(dirty_rect)
@@ -146,7 +146,7 @@ Friend Class CProgress
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         'paint background, new value color and redraw the 3D borders
         Dim g As Graphics = e.Graphics
-        Dim mySolidBrush As New SolidBrush(mBarColor_int)
+        Dim mySolidBrush As New SolidBrush(mBarColor_obj)
         ' With a range of 0..100 and value 40, the bar covers 40% of the client width.
         Dim percent_sng As Single = CType((mValue_int - mMinimum_int) / (mMaximum_int - mMinimum_int), Single)
         Dim myRectangle As Rectangle = ClientRectangle

@@ -244,14 +244,14 @@ Friend Class CodecJpg
         ' Output()
         '-------------------------------
         Dim packet_struct As Packet = Nothing
-        Dim time_dto As DateTime
+        Dim start_dat As DateTime
         Dim delay_int As Integer
         Dim kf_float As Single
 
         ' A stopped codec outputs nothing.
         If Not mPlaybackPaused_bool And Not mQuitting_bool Then
 
-            time_dto = Now
+            start_dat = Now
             ' hold back codec events
             mSleeping_bool = True
             clear_error()
@@ -268,7 +268,7 @@ Friend Class CodecJpg
 
             ' The display time is subtracted so each picture stays up for its duration. Example: a
             ' 1000 ms duration with 120 ms spent decoding gives an 880 ms delay.
-            delay_int = packet_struct.duration_int - CInt(Now.Subtract(time_dto).TotalMilliseconds)
+            delay_int = packet_struct.duration_int - CInt(Now.Subtract(start_dat).TotalMilliseconds)
             ' the timer in order to work needs a delay parameter greater than 0
             If delay_int <= 0 Then delay_int = 1
             ' Buffer overrun, accelerate

@@ -249,28 +249,28 @@ Friend Class CodecVorbis
                 Dim header_lng As Long
                 header_lng = BitConverter.ToInt64(packet_struct.data_byt, 0)
                 If header_lng = CMetaInfo.VORBIS_METAINFO_SIGNATURE Then
-                    Dim item_str As MetaInfoQueueItem
-                    Dim buf_int As Integer
+                    Dim item_struct As MetaInfoQueueItem
+                    Dim buffered_seconds_int As Integer
                     ' Seconds of audio already buffered, at 4 bytes per sampling-rate tick as in
                     ' PlaybackBufferLevel. Example: 882,000 bytes at 44100 give 5, so the title is
                     ' due 5 seconds from now. This needs a nonzero player SamplingRate, which
                     ' StartCodec sets.
-                    buf_int = CInt((mPlayer_obj.BufferedLength / (SIZEOF_SHORT * AUDIO_CHANNELS)) / mPlayer_obj.SamplingRate)
-                    item_str.play_dat = Now.AddSeconds(buf_int)
-                    item_str.xml_str = System.Text.Encoding.UTF8.GetString(packet_struct.data_byt, 8, packet_struct.length_int - 8)
-                    mMetaInfoQueue_obj.Enqueue(item_str)
+                    buffered_seconds_int = CInt((mPlayer_obj.BufferedLength / (SIZEOF_SHORT * AUDIO_CHANNELS)) / mPlayer_obj.SamplingRate)
+                    item_struct.play_dat = Now.AddSeconds(buffered_seconds_int)
+                    item_struct.xml_str = System.Text.Encoding.UTF8.GetString(packet_struct.data_byt, 8, packet_struct.length_int - 8)
+                    mMetaInfoQueue_obj.Enqueue(item_struct)
                     metainfo_bool = True
                 End If
             End If
             ' Due titles are checked only when a packet arrives, and at most one is released per
             ' packet, so a title can appear later than its play time.
             If mMetaInfoQueue_obj.Count > 0 Then
-                Dim item_str As MetaInfoQueueItem
-                item_str = CType(mMetaInfoQueue_obj.Peek, MetaInfoQueueItem)
-                If item_str.play_dat.CompareTo(Now) < 0 Then
+                Dim item_struct As MetaInfoQueueItem
+                item_struct = CType(mMetaInfoQueue_obj.Peek, MetaInfoQueueItem)
+                If item_struct.play_dat.CompareTo(Now) < 0 Then
                     mMetaInfoQueue_obj.Dequeue()
                     Dim metainfo_obj As New CMetaInfo
-                    metainfo_obj.Xml = item_str.xml_str
+                    metainfo_obj.Xml = item_struct.xml_str
                     If metainfo_obj.ErrorCode = 0 Then
                         ' Titles reuse DATA_AVAILABLE with the title as the event text. A parse
                         ' error sets ErrorCode instead.
