@@ -55,11 +55,7 @@ Friend Class CDemuxOutput
 
     Public ReadOnly Property PlaybackBufferLevel() As Single
         Get
-            Dim sng As Single
-
-            sng = mCodec_obj.PlaybackBufferLevel
-
-            Return sng
+            Return mCodec_obj.PlaybackBufferLevel
         End Get
     End Property
 

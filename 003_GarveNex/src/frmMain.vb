@@ -49,8 +49,6 @@ Public Class frmMain
     End Sub
 
     Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim outer_left_int As Integer
-        Dim outer_top_int As Integer
         Dim assembly_info_obj As CAssemblyInfo
         Dim tag_str As String
         Dim initial_page_index_str As String
@@ -68,11 +66,9 @@ Public Class frmMain
         ' designer size before the saved size is applied. Both fit routines keep these gaps
         ' constant.
         With grpDisplay
-            outer_left_int = Me.Width - (.Left + .Width)
-            outer_top_int = Me.Height - (.Top + .Height)
+            mOuter_horizontal_delta_int = Me.Width - (.Left + .Width)
+            mOuter_vertical_delta_int = Me.Height - (.Top + .Height)
         End With
-        mOuter_horizontal_delta_int = outer_left_int
-        mOuter_vertical_delta_int = outer_top_int
 
         assembly_info_obj = New CAssemblyInfo
         tag_str = assembly_info_obj.Version & " "
@@ -239,10 +235,8 @@ Public Class frmMain
     End Sub
 
     Private Sub trkVolume_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles trkVolume.Scroll
-        Dim trackbar_obj As TrackBar
         Dim codec_vorbis_obj As CodecVorbis
 
-        trackbar_obj = sender
         ' While muted the codec volume is left alone; enable_audio_playback applies the slider
         ' value on unmute.
         If is_audio_playback_enabled() AndAlso mCodecVorbis_obj IsNot Nothing Then
