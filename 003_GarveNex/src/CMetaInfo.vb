@@ -44,7 +44,7 @@ Friend Class CMetaInfo
     End Sub
 
     Private Sub init_metainfo()
-        mDoc_obj.LoadXml(CType(METAINFO_TEMPLATE_V1_0, String))
+        mDoc_obj.LoadXml(METAINFO_TEMPLATE_V1_0)
     End Sub
 
     Public ReadOnly Property ErrorCode() As Integer

@@ -465,7 +465,7 @@ Public Class frmMain
     Private Sub process_CodecVorbis_message(ByVal id_event_int As Integer, ByVal text_str As String)
         Select Case id_event_int
             Case CDemux.CodecEvents.DATA_AVAILABLE
-                sbpMessage.Text = "Playing " & CType(text_str, String)
+                sbpMessage.Text = "Playing " & text_str
         End Select
     End Sub
 #End Region '----------------------------------- Network events handling (incoming messages) -----------------------------------
