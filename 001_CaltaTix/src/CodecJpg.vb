@@ -286,10 +286,10 @@ Friend Class CodecJpg
                     End If
                 End If
                 'raise packet size event
-                Dim packet_size_sng As Double = _
+                Dim packet_size_dbl As Double = _
                     new_data_length_int / Common.BytesTransfered_milliseconds( _
                         mPeriod_int, mAdapter_obj.Bandwidth)
-                RaiseCodecEvent(CodecEvents.PACKET_SIZE, Str(packet_size_sng))
+                RaiseCodecEvent(CodecEvents.PACKET_SIZE, Str(packet_size_dbl))
             Else
                 'nope, wait and try again
                 System.Threading.Thread.Sleep(TIMING_RESOLUTION)

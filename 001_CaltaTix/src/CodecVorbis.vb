@@ -636,7 +636,7 @@ Friend Class CodecVorbis
         End If
 
         'output vorbis packets
-        Dim total_sent_int As Long = 0
+        Dim total_sent_lng As Long = 0
         Dim vorbis_length_int As Integer
         Dim vorbis_data_byt() As Byte
         ' Drains every packet the encoder has ready before more input is read. Quitting cuts the
@@ -645,7 +645,7 @@ Friend Class CodecVorbis
           vorbis_length_int = Me.mVorbisEncoder_obj.Output(vorbis_data_byt)
           If vorbis_length_int > 0 Then
             If Me.set_data_packet(vorbis_data_byt, vorbis_length_int) Then
-              total_sent_int = total_sent_int + vorbis_length_int
+              total_sent_lng = total_sent_lng + vorbis_length_int
             End If
           End If
         Loop Until vorbis_length_int = 0 Or Me.mQuitting_bool
